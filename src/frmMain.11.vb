@@ -519,12 +519,12 @@ Partial Public Class frmMain
                         End If
                     Else
                         sLoadFilePath = .FileName
-                        lblLoadFileName.Text = sLoadFilePath.Substring(sLoadFilePath.LastIndexOf("\") + 1)
-                        lblPath.Text = sLoadFilePath.Substring(0, sLoadFilePath.LastIndexOf("\"))
+                        lblLoadFileName.Text = sLoadFilePath.Substring(sLoadFilePath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+                        lblPath.Text = sLoadFilePath.Substring(0, sLoadFilePath.LastIndexOf(IO.Path.DirectorySeparatorChar))
                         lblDate.Text = FileDateTime(.FileName)
                         ' The chosen folder is saved back to the grid and the whole table is
                         ' written to XML, so the next dialog opens there.
-                        DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value = .FileName.Substring(0, .FileName.LastIndexOf("\"))
+                        DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value = .FileName.Substring(0, .FileName.LastIndexOf(IO.Path.DirectorySeparatorChar))
                         If DGV_Products.IsCurrentRowDirty = True Then
                             DGV_Products.EndEdit()
                         End If

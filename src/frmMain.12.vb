@@ -13,7 +13,6 @@ Partial Public Class frmMain
 #Region "Members"
 
     ' Hardware Control and Status
-    Public Const XOFF As Integer = &H13
 #End Region
 #Region "Definition File"
 
@@ -45,8 +44,8 @@ Partial Public Class frmMain
                     ' clears any earlier definition choice.
                     If .FileName <> "" Then
                         gFullFileDefinitionPath = .FileName
-                        lblDefinitionFileName.Text = gFullFileDefinitionPath.Substring(gFullFileDefinitionPath.LastIndexOf("\") + 1)
-                        lblPath.Text = gFullFileDefinitionPath.Substring(0, gFullFileDefinitionPath.LastIndexOf("\"))
+                        lblDefinitionFileName.Text = gFullFileDefinitionPath.Substring(gFullFileDefinitionPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+                        lblPath.Text = gFullFileDefinitionPath.Substring(0, gFullFileDefinitionPath.LastIndexOf(IO.Path.DirectorySeparatorChar))
                         ' The date shown is the firmware file's when one is set, otherwise the
                         ' definition file's.
                         If sLoadFilePath.Length > 0 Then

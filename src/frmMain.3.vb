@@ -91,8 +91,8 @@ Partial Public Class frmMain
                     ' FileName stays empty when the dialog is cancelled.
                     If (.FileName <> "") Then
                         If CheckLoadFile(.FileName) Then
-                            DGV_Products.Rows(nProductLoadSelectIndex).Cells(1).Value = .FileName.Substring(.FileName.LastIndexOf("\") + 1)
-                            DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value = .FileName.Substring(0, .FileName.LastIndexOf("\"))
+                            DGV_Products.Rows(nProductLoadSelectIndex).Cells(1).Value = .FileName.Substring(.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+                            DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value = .FileName.Substring(0, .FileName.LastIndexOf(IO.Path.DirectorySeparatorChar))
                             ' Commit any pending grid edit, or WriteXml would save the old cell
                             ' values.
                             If DGV_Products.IsCurrentRowDirty() = True Then DGV_Products.EndEdit()

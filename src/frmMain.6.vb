@@ -377,12 +377,12 @@ Partial Public Class frmMain
         '================================
         sPath = Application.CommonAppDataPath
 
-        ' The rest of the method runs only when the common data path contains a backslash after
+        ' The rest of the method runs only when the common data path contains a directory separator after
         ' its first character.
-        If sPath.LastIndexOf("\") > 0 And sPath.LastIndexOf("\") < sPath.Length Then
-            sPath2 = sPath.Substring(0, sPath.LastIndexOf("\") + 1)
-            If sPath2.LastIndexOf("\") > 0 And sPath2.LastIndexOf("\") < sPath2.Length Then
-                sPath2 = sPath2.Substring(0, sPath2.LastIndexOf("\") + 1)
+        If sPath.LastIndexOf(IO.Path.DirectorySeparatorChar) > 0 And sPath.LastIndexOf(IO.Path.DirectorySeparatorChar) < sPath.Length Then
+            sPath2 = sPath.Substring(0, sPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+            If sPath2.LastIndexOf(IO.Path.DirectorySeparatorChar) > 0 And sPath2.LastIndexOf(IO.Path.DirectorySeparatorChar) < sPath2.Length Then
+                sPath2 = sPath2.Substring(0, sPath2.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                 If bResetProducts = False Then
                     With OpenFileDlg
                         .InitialDirectory = sUserApplicationDirectory

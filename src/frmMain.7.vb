@@ -94,7 +94,6 @@ Partial Public Class frmMain
                 SerialPortLoad.PortName = CommPort                                                          'Apply comm port
                 SerialPortLoad.RtsEnable = False
                 SerialPortLoad.DtrEnable = False
-                SerialPortLoad.DiscardNull = True   'Don't send nulls to the receive buffer
                 SerialPortLoad.Encoding = System.Text.Encoding.ASCII
                 SerialPortLoad.Open()
 
@@ -146,7 +145,6 @@ Partial Public Class frmMain
             SerialPortLoad.DtrEnable = False
             ' Null bytes must stay in the input so that the receive routines can report them,
             ' whereas OpenSerialCommunications discards them.
-            SerialPortLoad.DiscardNull = False
             ' Unlike the ASCII encoding in OpenSerialCommunications, which writes "?" for every
             ' character above 127, code page 1252 encodes each character it maps as a single byte.
             SerialPortLoad.Encoding = System.Text.Encoding.GetEncoding(1252)
@@ -207,8 +205,7 @@ Partial Public Class frmMain
             SerialPortLoad.RtsEnable = True
             SerialPortLoad.DtrEnable = True    'DTR line is asserted
             ' ReadBufferSize and Handshake are assigned only here, so the other open routines keep
-            ' whatever this routine last set. DiscardNull is not assigned here, so it keeps the
-            ' value from the previous open.
+            ' whatever this routine last set.
             SerialPortLoad.ReadBufferSize = 250
             ' Code page 28591 maps characters 0 to 255 one-to-one onto bytes, so byte values pass
             ' through unchanged in both directions.

@@ -1,12 +1,6 @@
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' Where these constants are used, their decimal ToString text ("19" and "17") goes into
-    ''' LastSerialResponse, not the control bytes themselves.
-    ''' </summary>
-    Public Const XOFF As Integer = &H13  'stop
-    Public Const XON As Integer = &H11   'start
 
     Private Function SendNextRecord() As Boolean
         Dim bstatus As Boolean = False

@@ -225,7 +225,6 @@ Partial Class frmMain
         '
         'SerialPortLoad
         '
-        Me.SerialPortLoad.DiscardNull = True
         Me.SerialPortLoad.ReadTimeout = 1000
         Me.SerialPortLoad.WriteTimeout = 1000
         '

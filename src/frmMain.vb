@@ -118,9 +118,9 @@ Partial Public Class frmMain
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ModSettings.MyExeName = Application.ExecutablePath
-        ' Keeps only the file name after the last backslash and drops everything from its first
+        ' Keeps only the file name after the last directory separator and drops everything from its first
         ' dot, so "C:\Tools\LanneVo.exe" becomes "LanneVo", which is used as the window title.
-        ModSettings.MyExeName = ModSettings.MyExeName.Substring(ModSettings.MyExeName.LastIndexOf("\") + 1)
+        ModSettings.MyExeName = ModSettings.MyExeName.Substring(ModSettings.MyExeName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         ModSettings.MyExeName = ModSettings.MyExeName.Substring(0, ModSettings.MyExeName.IndexOf("."))
         Me.Text = ModSettings.MyExeName
         ParseCommandLineArgs()

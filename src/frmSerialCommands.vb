@@ -778,10 +778,10 @@ Public Class frmSerialCommands
         Dim sSerialCommandsFileName As String = ""
 
         CommonAppDataFolder = System.Windows.Forms.Application.CommonAppDataPath
-        If CommonAppDataFolder.LastIndexOf("\") > 0 And CommonAppDataFolder.LastIndexOf("\") < CommonAppDataFolder.Length Then
-            Path = CommonAppDataFolder.Substring(0, CommonAppDataFolder.LastIndexOf("\") + 1)
-            If Path.LastIndexOf("\") > 0 And Path.LastIndexOf("\") < Path.Length Then
-                Path = Path.Substring(0, Path.LastIndexOf("\") + 1)
+        If CommonAppDataFolder.LastIndexOf(IO.Path.DirectorySeparatorChar) > 0 And CommonAppDataFolder.LastIndexOf(IO.Path.DirectorySeparatorChar) < CommonAppDataFolder.Length Then
+            Path = CommonAppDataFolder.Substring(0, CommonAppDataFolder.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+            If Path.LastIndexOf(IO.Path.DirectorySeparatorChar) > 0 And Path.LastIndexOf(IO.Path.DirectorySeparatorChar) < Path.Length Then
+                Path = Path.Substring(0, Path.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                 If bResetProducts = False Then
                     oDialog.InitialDirectory = sUserApplicationDirectory
                     oDialog.Filter = "Load Files (LanneVo_SerialCommands.xml) | LanneVo_SerialCommands.xml"
@@ -875,7 +875,7 @@ Public Class frmSerialCommands
             Catch Exc As Exception
             End Try
             Return False
-        End If 'If CommonAppDataFolder.LastIndexOf("\") > 0 And CommonAppDataFolder.LastIndexOf("\") < CommonAppDataFolder.Length Then
+        End If 'If CommonAppDataFolder.LastIndexOf(IO.Path.DirectorySeparatorChar) > 0 And CommonAppDataFolder.LastIndexOf(IO.Path.DirectorySeparatorChar) < CommonAppDataFolder.Length Then
         Return False
     End Function
 
