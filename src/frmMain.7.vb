@@ -143,8 +143,7 @@ Partial Public Class frmMain
             SerialPortLoad.PortName = CommPort                                                          'Apply comm port
             SerialPortLoad.RtsEnable = False
             SerialPortLoad.DtrEnable = False
-            ' Null bytes must stay in the input so that the receive routines can report them,
-            ' whereas OpenSerialCommunications discards them.
+            ' Null bytes stay in the input so that the receive routines can report them.
             ' Unlike the ASCII encoding in OpenSerialCommunications, which writes "?" for every
             ' character above 127, code page 1252 encodes each character it maps as a single byte.
             SerialPortLoad.Encoding = System.Text.Encoding.GetEncoding(1252)
