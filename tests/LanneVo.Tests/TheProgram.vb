@@ -58,7 +58,7 @@ Public Module TheProgram
     Public Sub WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 30)
         Dim limit = DateTime.Now.AddSeconds(seconds)
         Do Until SafeCheck(condition)
-            If DateTime.Now > limit Then Throw New TimeoutException("condition not met in " & seconds & " s")
+            If DateTime.Now > limit Then Throw New TimeoutException("condition not met in " & seconds & " s; open: " & String.Join(" | ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.Text & ": " & MessageText(f))) & "; status: " & Status())
             Threading.Thread.Sleep(100)
         Loop
     End Sub
@@ -83,6 +83,7 @@ Public Module TheProgram
     ''' <summary>Waits until the form is gone and the handler that showed it has returned.</summary>
     Public Sub WaitClosed(ByVal shown As Form)
         WaitUntil(Function() Not Application.OpenForms.Cast(Of Form).Contains(shown))
+        Threading.Thread.Sleep(300)
         OnUi(Sub() Application.DoEvents())
     End Sub
 
@@ -101,6 +102,68 @@ Public Module TheProgram
 
     Public Function Status() As String
         Return OnUi(Function() mMain.SS_Status.Items(0).Text)
+    End Function
+
+    ''' <summary>Shows the product in its category and selects it.</summary>
+    Public Sub SelectProduct(ByVal product As String)
+        Main()
+        Dim system = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = product)(7).ToString
+        Dim radio = If(system = "Y", mMain.rbtnCamera, If(system = "2", mMain.rbtnAudio, If(system = "D", mMain.rBbtnDiscontinued, mMain.rbtnControl)))
+        OnUi(Sub()
+                 radio.Checked = True
+                 radio.PerformClick()
+                 mMain.CboProducts.SelectedItem = product
+             End Sub)
+    End Sub
+
+    ''' <summary>Answers the open file dialog whose title holds titlePart with the file path.</summary>
+    Public Sub ChooseFile(ByVal titlePart As String, ByVal path As String)
+        Dim dlg = WaitForForm(Function(f) f.Text.Contains(titlePart) AndAlso f.Controls.OfType(Of Button).Any(Function(b) b.Text = "Open"))
+        dlg.Invoke(New Action(Sub()
+                                  dlg.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox)).Text = path
+                                  dlg.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
+                              End Sub))
+        WaitClosed(dlg)
+    End Sub
+
+    ''' <summary>Selects the product and picks its load file through Select Load File.</summary>
+    Public Sub SelectLoadFile(ByVal product As String, ByVal path As String)
+        SelectProduct(product)
+        Click(mMain.BtnNewLoadFile)
+        ChooseFile("Load File", path)
+    End Sub
+
+    ''' <summary>Presses Start and waits until the load has ended; returns the status text.</summary>
+    Public Function RunLoad(Optional ByVal seconds As Integer = 120) As String
+        OnUi(Sub() mMain.SS_Status.Items(0).Text = "")
+        Click(mMain.BtnStart)
+        WaitUntil(Function() OnUi(Function() mMain.BtnStart.Text = "Cancel" OrElse mMain.SS_Status.Items(0).Text <> ""), seconds)
+        WaitUntil(Function() OnUi(Function() mMain.BtnStart.Text = "Start" AndAlso mMain.GroupBox1.Enabled), seconds)
+        Return Status()
+    End Function
+
+    ''' <summary>A load file folder of the test run.</summary>
+    Public Function LoadFilePath(ByVal name As String) As String
+        Dim folder = IO.Path.Combine(UserDirectory, "loads")
+        IO.Directory.CreateDirectory(folder)
+        Return IO.Path.Combine(folder, name)
+    End Function
+
+    ''' <summary>An Intel-hex serial load file: header, processor line, data records, EOF record.</summary>
+    Public Function WriteHexFile(ByVal name As String, ByVal processor As String, ByVal records As Integer, Optional ByVal badRecord As Integer = -1) As String
+        Dim lines As New List(Of String) From {";Serial_Load", "; " & processor}
+        For n = 0 To records - 1
+            Dim bytes As New List(Of Byte) From {16, CByte((n * 16) >> 8 And 255), CByte(n * 16 And 255), 0}
+            bytes.AddRange(Enumerable.Range(0, 16).Select(Function(i) CByte((n + i) And 255)))
+            Dim sum = CByte((256 - bytes.Sum(Function(b) CInt(b)) Mod 256) Mod 256)
+            If n = badRecord Then sum = CByte((sum + 1) And 255)
+            bytes.Add(sum)
+            lines.Add(":" & String.Concat(bytes.Select(Function(b) b.ToString("X2"))))
+        Next
+        lines.Add(":00000001FF")
+        Dim path = LoadFilePath(name)
+        IO.File.WriteAllLines(path, lines)
+        Return path
     End Function
 
     Public Function ProductsOf(ByVal cameraSystem As String) As String()

@@ -1,0 +1,91 @@
+''' <summary>
+''' Device stand-in (not a device): plays one family of the devices LanneVo loads, on the device
+''' side of the stand-in serial line (/dev/ttyUSB91, or $DEVICE_PORT). It answers only from what it
+''' receives (checksums checked, bytes counted and stored) and prints what it got.
+''' Usage: Device.exe FAMILY [IDENTITY]
+'''   record [ID]   Intel-hex record boot loader (dsPIC / PIC24 / PIC18); ";ID" verification
+'''   cc8531        audio boot loader: "spib V..." answered READY, then the record loader
+''' </summary>
+Module Device
+
+    Private Port As IO.Ports.SerialPort
+
+    Sub Main(ByVal args() As String)
+        Dim family As String = args(0).ToLower()
+        Dim identity As String = If(args.Length > 1, args(1), "")
+        Port = New IO.Ports.SerialPort(If(Environment.GetEnvironmentVariable("DEVICE_PORT"), "/dev/ttyUSB91"), 9600)
+        Port.Encoding = Text.Encoding.GetEncoding(28591)
+        Port.Open()
+        Port.DiscardInBuffer()
+        Console.WriteLine("ready " & family)
+        Select Case family
+            Case "record"
+                RecordLoader(identity)
+            Case "cc8531"
+                Dim request As String = ReadLine()
+                Console.WriteLine("request " & request)
+                If request.StartsWith("spib V") Then
+                    Reply(Text.Encoding.ASCII.GetBytes("spib READY" & vbCrLf))
+                    Port.BaudRate = 19200
+                    RecordLoader(identity)
+                End If
+            Case Else
+                Console.WriteLine("unknown family " & family)
+        End Select
+    End Sub
+
+    ''' <summary>Reads up to a CR; LF bytes are skipped.</summary>
+    Function ReadLine() As String
+        Dim line As New Text.StringBuilder
+        Do
+            Dim b As Integer = Port.ReadByte()
+            If b = 13 Then Return line.ToString()
+            If b <> 10 Then line.Append(ChrW(b))
+        Loop
+    End Function
+
+    ''' <summary>Each reply goes out in one write.</summary>
+    Sub Reply(ByVal ParamArray bytes() As Byte)
+        Port.Write(bytes, 0, bytes.Length)
+    End Sub
+
+    Function HexBytes(ByVal text As String) As Byte()
+        If text.Length Mod 2 <> 0 OrElse Not text.All(Function(c) Uri.IsHexDigit(c)) Then Return Nothing
+        Return Enumerable.Range(0, text.Length \ 2).Select(Function(i) Convert.ToByte(text.Substring(i * 2, 2), 16)).ToArray()
+    End Function
+
+    Sub RecordLoader(ByVal identity As String)
+        Dim records As Integer = 0
+        Dim dataBytes As Integer = 0
+        Do
+            Dim line As String = ReadLine().Trim()
+            If line.StartsWith(":") Then
+                Dim record As Byte() = HexBytes(line.Substring(1))
+                If record Is Nothing OrElse record.Length < 5 OrElse record(0) <> record.Length - 5 OrElse record.Sum(Function(b) CInt(b)) Mod 256 <> 0 Then
+                    Console.WriteLine("refused " & line)
+                    Reply(&H15)
+                Else
+                    records += 1
+                    dataBytes += record(0)
+                    Reply(6)
+                    If record(3) = 1 Then Console.WriteLine("loaded {0} records, {1} data bytes", records, dataBytes)
+                End If
+            ElseIf line.StartsWith("#Serial_Load") Then
+                Console.WriteLine("speed change to 57600")
+                Reply(27)
+                Port.BaudRate = 57600
+            ElseIf line.StartsWith(";") Then
+                Console.WriteLine("directive " & line)
+                If identity <> "" AndAlso line.Substring(1) = identity Then
+                    Reply(&H13, &H16, 6, &H11)
+                Else
+                    Reply(6)
+                End If
+            Else
+                Console.WriteLine("refused " & line)
+                Reply(&H15)
+            End If
+        Loop
+    End Sub
+
+End Module
