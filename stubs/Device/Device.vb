@@ -5,6 +5,8 @@
 ''' Usage: Device.exe FAMILY [IDENTITY]
 '''   record [ID]   Intel-hex record boot loader (dsPIC / PIC24 / PIC18); ";ID" verification
 '''   cc8531        audio boot loader: "spib V..." answered READY, then the record loader
+'''   ti [CAPACITY] DSP boot loader (TMS320C5535 / ADSP-21479 / ADSP-21489): "ml SIZE" or "bl SIZE",
+'''                 16-byte blocks, 16-bit checksum; a SIZE over CAPACITY is answered with 4199
 ''' </summary>
 Module Device
 
@@ -29,6 +31,8 @@ Module Device
                     Port.BaudRate = 19200
                     RecordLoader(identity)
                 End If
+            Case "ti"
+                DspLoader(If(identity = "", Integer.MaxValue, CInt(identity)))
             Case Else
                 Console.WriteLine("unknown family " & family)
         End Select
@@ -86,6 +90,38 @@ Module Device
                 Reply(&H15)
             End If
         Loop
+    End Sub
+
+    Sub DspLoader(ByVal capacity As Integer)
+        Dim request As String = ReadLine().Trim()
+        Console.WriteLine("request " & request)
+        Dim size As Integer = CInt(request.Split(" "c)(1))
+        If size > capacity Then
+            Reply(Text.Encoding.ASCII.GetBytes(vbCrLf & "4199 Image size " & size & " over " & capacity & vbCrLf & ">"))
+            Return
+        End If
+        Reply(Text.Encoding.ASCII.GetBytes("READY" & vbCrLf))
+        Dim sum As Integer = 0
+        Dim received As Integer = 0
+        Do While received < size
+            For n = 1 To Math.Min(16, size - received)
+                sum += Port.ReadByte()
+                received += 1
+            Next
+            Reply(6)
+        Loop
+        Dim checksum As Integer = Port.ReadByte() << 8
+        checksum = checksum Or Port.ReadByte()
+        Console.WriteLine("received {0} bytes, sum {1:X4}, checksum {2:X4}", received, sum And &HFFFF, checksum)
+        If ((sum + checksum) And &HFFFF) = 0 Then
+            Reply(6)
+            Threading.Thread.Sleep(500)
+            Console.WriteLine("installed")
+            Reply(6)
+        Else
+            Console.WriteLine("checksum mismatch")
+            Reply(&H15)
+        End If
     End Sub
 
 End Module
