@@ -66,9 +66,9 @@ Partial Public Class frmMain
 		' state cannot stall or release this one.
 		bXOFF_Active = False
 		bACK_Received = False
-		' FPGA_V3 builds its path from grid cells 1 and 2 and hands the whole load to
-		' FPGA_V3_BlockLoad. A missing file just re-enables the form with no message.
-		If DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).FormattedValue.ToString.ToUpper = "FPGA_V3" Then
+		' FPGA_V3 and FPGA_V4 build their path from grid cells 1 and 2 and hand the whole load to
+		' FPGA_V3_BlockLoad or FPGA_V4_AckLoad. A missing file just re-enables the form with no message.
+		If DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).FormattedValue.ToString.ToUpper = "FPGA_V3" Or DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).FormattedValue.ToString.ToUpper = "FPGA_V4" Then
 			lblLoadFileName.Text = DGV_Products.Rows(nProductLoadSelectIndex).Cells(1).Value
 			sLoadFilePath = DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value + "\" + lblLoadFileName.Text
 			If System.IO.File.Exists(sLoadFilePath) Then
@@ -78,7 +78,11 @@ Partial Public Class frmMain
 				nLoadFileLength = FileLen(sLoadFilePath)
 				lblPath.Text = DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value
 				lblDate.Text = FileDateTime(sLoadFilePath)
-				FPGA_V3_BlockLoad(sLoadFilePath)
+				If DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).FormattedValue.ToString.ToUpper = "FPGA_V3" Then
+					FPGA_V3_BlockLoad(sLoadFilePath)
+				Else
+					FPGA_V4_AckLoad(sLoadFilePath)
+				End If
 			End If
 			DisableForLoad(False)
 			Exit Sub

@@ -7,6 +7,11 @@
 '''   cc8531        audio boot loader: "spib V..." answered READY, then the record loader
 '''   ti [CAPACITY] DSP boot loader (TMS320C5535 / ADSP-21479 / ADSP-21489): "ml SIZE" or "bl SIZE",
 '''                 16-byte blocks, 16-bit checksum; a SIZE over CAPACITY is answered with 4199
+'''   fpga ID       HD-18 video board console (FPGA): "CMD>", identity ID on "I", "L", S-records,
+'''                 flash commit dialogue after S9 (Y, password, flash updated)
+'''   video ID      video board console answering E0 (FPGA_V2, FPGA_V passthrough, UXHD tunnel,
+'''                 CCU CAT-5 / wireless): identity ID on "V", "l", "W...", "L", S-records, "U...", "p"
+'''   fiber ID      CCU fiber video board (FPGA_V4): identity ID on "V", S-records paced with XOFF/XON
 ''' </summary>
 Module Device
 
@@ -33,6 +38,8 @@ Module Device
                 End If
             Case "ti"
                 DspLoader(If(identity = "", Integer.MaxValue, CInt(identity)))
+            Case "fpga", "video", "fiber"
+                VideoConsole(family, identity)
             Case Else
                 Console.WriteLine("unknown family " & family)
         End Select
@@ -122,6 +129,94 @@ Module Device
             Console.WriteLine("checksum mismatch")
             Reply(&H15)
         End If
+    End Sub
+
+    ''' <summary>A console message ends at a CR or after 200 ms of silence.</summary>
+    Function ReadMessage() As String
+        Dim message As New Text.StringBuilder
+        Do
+            Try
+                Dim b As Integer = Port.ReadByte()
+                If b = 13 Then Exit Do
+                If b <> 10 Then message.Append(ChrW(b))
+                Port.ReadTimeout = 200
+            Catch ex As TimeoutException
+                Exit Do
+            End Try
+        Loop
+        Port.ReadTimeout = -1
+        Return message.ToString()
+    End Function
+
+    Sub ReplyText(ByVal message As String)
+        Reply(Text.Encoding.ASCII.GetBytes(message & vbCrLf))
+    End Sub
+
+    Sub VideoConsole(ByVal family As String, ByVal identity As String)
+        Dim pending As String = ""
+        Dim records As Integer = 0
+        Dim dataBytes As Integer = 0
+        Do
+            Dim message As String = ReadMessage()
+            If message = "" AndAlso pending = "" Then ReplyText("CMD>")
+            pending &= message
+            Do While pending.Length > 0
+                If pending.StartsWith("LGOOD") Then
+                    Console.WriteLine("section LGOOD")
+                    pending = pending.Substring(5)
+                ElseIf pending.StartsWith("S") AndAlso pending.Length > 1 AndAlso Char.IsDigit(pending(1)) Then
+                    If pending.Length < 4 Then Exit Do
+                    Dim recordLength As Integer = 4 + 2 * Convert.ToInt32(pending.Substring(2, 2), 16)
+                    If pending.Length < recordLength Then Exit Do
+                    Dim record As String = pending.Substring(0, recordLength)
+                    pending = pending.Substring(recordLength)
+                    Dim bytes As Byte() = HexBytes(record.Substring(2))
+                    If bytes Is Nothing OrElse bytes.Sum(Function(b) CInt(b)) Mod 256 <> 255 Then
+                        Console.WriteLine("refused " & record)
+                        ReplyText("E4")
+                        Continue Do
+                    End If
+                    records += 1
+                    If "123".Contains(record(1)) Then dataBytes += bytes.Length - 3 - AscW(record(1)) + AscW("0")
+                    If family = "fiber" Then
+                        Reply(&H13)
+                        Threading.Thread.Sleep(20)
+                        Reply(&H11)
+                    End If
+                    If "789".Contains(record(1)) Then
+                        Console.WriteLine("accepted {0} S records, {1} data bytes", records, dataBytes)
+                        If family = "fpga" Then ReplyText("ENTER Y TO SAVE TO FLASH")
+                        If family = "video" Then ReplyText("E0")
+                    ElseIf family <> "fiber" Then
+                        ReplyText("GetNextRecord(CR)")
+                    End If
+                Else
+                    Console.WriteLine("command " & pending)
+                    Select Case pending
+                        Case "I"
+                            ReplyText(identity & vbCrLf & "CMD>")
+                        Case "V"
+                            ReplyText(identity)
+                        Case "L"
+                            ReplyText("UPDATE RECORD" & vbCrLf & "GetNextRecord(CR)")
+                        Case "l", "p"
+                            ReplyText("E0")
+                        Case "Y"
+                            ReplyText("ENTER PASSWORD")
+                        Case "GOOD"
+                            ReplyText("FLASH UPDATING -- PLEASE WAIT")
+                            Threading.Thread.Sleep(5000)
+                            Console.WriteLine("flash updated")
+                            ReplyText("FLASH UPDATED SUCCESSFULLY")
+                        Case Else
+                            If pending.StartsWith("W") OrElse pending.StartsWith("U") Then
+                                ReplyText("E0")
+                            End If
+                    End Select
+                    pending = ""
+                End If
+            Loop
+        Loop
     End Sub
 
 End Module

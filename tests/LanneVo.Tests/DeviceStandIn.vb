@@ -43,6 +43,7 @@ Public Class DeviceStandIn
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Console.WriteLine(String.Join(Environment.NewLine, Output()))
         If Not proc.HasExited Then proc.Kill()
         proc.WaitForExit()
         proc.Dispose()

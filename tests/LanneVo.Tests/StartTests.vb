@@ -70,7 +70,8 @@ Public Class StartTests
         Assert.Equal(folder, OnUi(Function() main.lblPath.Text))
         Assert.NotEqual("", OnUi(Function() main.lblDate.Text))
         Assert.True(OnUi(Function() main.BtnStart.Enabled AndAlso main.BtnNewLoadFile.Enabled))
-        OnUi(Sub() main.CboProducts.SelectedItem = "AutoPresenter")
+        LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "ControlVIEW XHD")(1) = ""
+        OnUi(Sub() main.CboProducts.SelectedItem = "ControlVIEW XHD")
         Assert.Equal("", OnUi(Function() main.lblLoadFileName.Text))
         Assert.False(OnUi(Function() main.BtnStart.Enabled))
     End Sub
