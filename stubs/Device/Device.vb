@@ -12,6 +12,9 @@
 '''   video ID      video board console answering E0 (FPGA_V2, FPGA_V passthrough, UXHD tunnel,
 '''                 CCU CAT-5 / wireless): identity ID on "V", "l", "W...", "L", S-records, "U...", "p"
 '''   fiber ID      CCU fiber video board (FPGA_V4): identity ID on "V", S-records paced with XOFF/XON
+'''   visca MODEL   VISCA camera: commands acknowledged and completed, version inquiries answered with
+'''                 MODEL, serial load query and mode; pixel correction only on an HD18 model;
+'''                 text lines echoed
 ''' </summary>
 Module Device
 
@@ -40,6 +43,8 @@ Module Device
                 DspLoader(If(identity = "", Integer.MaxValue, CInt(identity)))
             Case "fpga", "video", "fiber"
                 VideoConsole(family, identity)
+            Case "visca"
+                ViscaCamera(identity)
             Case Else
                 Console.WriteLine("unknown family " & family)
         End Select
@@ -216,6 +221,45 @@ Module Device
                     pending = ""
                 End If
             Loop
+        Loop
+    End Sub
+
+    Sub ViscaCamera(ByVal model As String)
+        Do
+            Dim first As Integer = Port.ReadByte()
+            If first >= &H80 AndAlso first <> &HFF Then
+                Dim packet As New List(Of Byte) From {CByte(first)}
+                Do
+                    packet.Add(CByte(Port.ReadByte()))
+                Loop Until packet.Last() = &HFF
+                Dim shown As String = String.Join(" ", packet.Select(Function(b) b.ToString("X2")))
+                Console.WriteLine("packet " & shown)
+                If packet.Count = 5 AndAlso shown.EndsWith("09 00 02 FF") Then
+                    Dim version As New List(Of Byte) From {&H90, &H50}
+                    version.AddRange(Text.Encoding.ASCII.GetBytes(model & " V1.0"))
+                    version.Add(&HFF)
+                    Reply(version.ToArray())
+                ElseIf shown = "89 09 08 00 FF" Then
+                    Reply(&H90, &H50, 3, &HFF)
+                ElseIf packet.Count > 3 AndAlso packet(1) = 1 AndAlso packet(2) = 8 AndAlso (packet(3) = 4 OrElse packet(3) = 2) AndAlso packet(0) = &H81 Then
+                    If model.ToUpper().Contains("HD18") Then
+                        Reply(&H90, &H41, &HFF)
+                        Threading.Thread.Sleep(1000)
+                        Console.WriteLine("pixel correction done")
+                        Reply(&H90, &H51, &HFF)
+                    Else
+                        Reply(&H90, &H61, &H41, &HFF)
+                    End If
+                ElseIf packet.Count > 3 AndAlso packet(1) = 1 Then
+                    Reply(&H90, &H41, &HFF, &H90, &H51, &HFF)
+                Else
+                    Reply(&H90, &H60, 2, &HFF)
+                End If
+            ElseIf first <> 10 Then
+                Dim line As String = If(first = 13, "", ChrW(first) & ReadLine())
+                Console.WriteLine("text " & line)
+                Reply(Text.Encoding.ASCII.GetBytes(line & vbCr))
+            End If
         Loop
     End Sub
 

@@ -13,7 +13,17 @@ Public Module TheProgram
     Public StartPortList As String() = {}
     Private mMain As LanneVo.frmMain
 
+    ''' <summary>The running main form; windows a failed test left open are closed first.</summary>
     Public Function Main() As LanneVo.frmMain
+        Started()
+        For Each leftover In Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot mMain AndAlso f.Visible).ToArray()
+            leftover.Invoke(New Action(AddressOf leftover.Close))
+            WaitClosed(leftover)
+        Next
+        Return mMain
+    End Function
+
+    Private Function Started() As LanneVo.frmMain
         If mMain Is Nothing Then StartProgram()
         Return mMain
     End Function
@@ -106,7 +116,7 @@ Public Module TheProgram
 
     ''' <summary>Shows the product in its category and selects it.</summary>
     Public Sub SelectProduct(ByVal product As String)
-        Main()
+        Started()
         Dim system = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = product)(7).ToString
         Dim radio = If(system = "Y", mMain.rbtnCamera, If(system = "2", mMain.rbtnAudio, If(system = "D", mMain.rBbtnDiscontinued, mMain.rbtnControl)))
         OnUi(Sub()
