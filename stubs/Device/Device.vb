@@ -15,6 +15,9 @@
 '''   visca MODEL   VISCA camera: commands acknowledged and completed, version inquiries answered with
 '''                 MODEL, serial load query and mode; pixel correction only on an HD18 model;
 '''                 text lines echoed
+'''   gp_mh322      camera module of the PowerVIEW HD-22 / HD-30: Sanyo frames (80/A0 ... FF) and
+'''                 Panasonic STX...ETX text commands; flash image 40000..EFFFB (FF where unwritten)
+'''                 written from %WFZ run-length data, %RFS answered with its sum; EEPROM writes stored
 ''' </summary>
 Module Device
 
@@ -45,6 +48,8 @@ Module Device
                 VideoConsole(family, identity)
             Case "visca"
                 ViscaCamera(identity)
+            Case "gp_mh322"
+                CameraModule()
             Case Else
                 Console.WriteLine("unknown family " & family)
         End Select
@@ -262,5 +267,125 @@ Module Device
             End If
         Loop
     End Sub
+
+    Private ReadOnly Flash(&HEFFFB) As Byte
+    Private ReadOnly EEProm(&HFFFF) As Byte
+
+    Sub CameraModule()
+        For n = 0 To Flash.Length - 1
+            Flash(n) = &HFF
+        Next
+        Do
+            Dim first As Integer = Port.ReadByte()
+            Dim frame As New List(Of Byte)
+            If first = 2 Then
+                Do
+                    Dim b As Integer = Port.ReadByte()
+                    If b = 3 Then Exit Do
+                    frame.Add(CByte(b))
+                Loop
+                Dim answer As String = PanasonicCommand(frame.ToArray())
+                Reply(New Byte() {2}.Concat(Text.Encoding.ASCII.GetBytes(answer)).Concat({CByte(3)}).ToArray())
+            ElseIf first >= &H80 AndAlso first <> &HFF Then
+                frame.Add(CByte(first))
+                Do
+                    frame.Add(CByte(Port.ReadByte()))
+                Loop Until frame.Last() = &HFF
+                Reply(SanyoCommand(frame.ToArray()))
+            End If
+        Loop
+    End Sub
+
+    ''' <summary>Sanyo frame: header, fields, checksum (two's complement of the sum, 7 bits), FF.</summary>
+    Function SanyoCommand(ByVal frame As Byte()) As Byte()
+        Dim shown As String = String.Join(" ", frame.Select(Function(b) b.ToString("X2")))
+        Dim sum As Integer = frame.Take(frame.Length - 2).Sum(Function(b) CInt(b))
+        If (((sum And &HFF) Xor &HFF) + 1 And &H7F) <> frame(frame.Length - 2) Then
+            Console.WriteLine("sanyo refused " & shown)
+            Return {&HC0, &HFB}
+        End If
+        Console.WriteLine("sanyo " & shown)
+        If frame.Length < 9 Then Return {&HC0, &HFA}
+        Dim address As Integer = CInt(frame(3)) << 12 Or CInt(frame(4)) << 8 Or CInt(frame(5)) << 4 Or frame(6)
+        If frame(0) = &HA0 AndAlso frame.Length = 11 Then
+            EEProm(address) = CByte(CInt(frame(7)) << 4 Or frame(8))
+            Console.WriteLine("eeprom {0:X4} = {1:X2}", address, EEProm(address))
+            Return {&HC0, &HFA}
+        End If
+        Return {&HC0, CByte(EEProm(address) >> 4), CByte(EEProm(address) And 15), &HFA}
+    End Function
+
+    Function PanasonicCommand(ByVal frame As Byte()) As String
+        Dim fields As String() = Text.Encoding.GetEncoding(28591).GetString(frame).Split(":"c)
+        Dim command As String = fields(0)
+        If command = "%WFZ" Then Return WriteFlashFrame(frame)
+        Console.WriteLine("panasonic " & Text.Encoding.GetEncoding(28591).GetString(frame))
+        Select Case command
+            Case "%EF"
+                Dim block As Integer = Convert.ToInt32(fields(1), 16)
+                For n = block To Math.Min(block + &HFFFF, Flash.Length - 1)
+                    Flash(n) = &HFF
+                Next
+            Case "%RFS"
+                Dim sum As Integer = 0
+                For n = &H40000 To &HEFFFB
+                    sum += Flash(n)
+                Next
+                Console.WriteLine("flash sum {0:X8}", sum)
+                Return "%RFS:" & sum.ToString("X8")
+            Case "%WE"
+                Dim data As Integer = Convert.ToInt32(fields(3), 16)
+                If (data Xor &HAA) <> Convert.ToInt32(fields(4), 16) Then Return "%WE:NG"
+                EEProm(Convert.ToInt32(fields(1), 16)) = CByte(data)
+                Console.WriteLine("eeprom {0} = {1:X2}", fields(1), data)
+            Case "%RE"
+                Return "%RE:" & EEProm(Convert.ToInt32(fields(1), 16)).ToString("X2")
+        End Select
+        Return command & ":OK"
+    End Function
+
+    ''' <summary>%WFZ:address:size:data:xor - data run-length coded ($ byte count) with # escapes.</summary>
+    Function WriteFlashFrame(ByVal frame As Byte()) As String
+        Dim header As String = Text.Encoding.ASCII.GetString(frame, 0, 17)
+        Dim address As Integer = Convert.ToInt32(header.Substring(5, 6), 16)
+        Dim size As Integer = Convert.ToInt32(header.Substring(12, 4), 16)
+        Dim coded As Byte() = frame.Skip(17).Take(frame.Length - 20).ToArray()
+        Dim check As Byte = &HAA
+        For Each b In coded
+            check = check Xor b
+        Next
+        If check <> Convert.ToInt32(Text.Encoding.ASCII.GetString(frame, frame.Length - 2, 2), 16) Then
+            Console.WriteLine("flash frame refused at {0:X6}", address)
+            Return "%WFZ:NG"
+        End If
+        Dim data As New List(Of Byte)
+        Dim escapes As String = "23" & "6ACESTj"
+        Dim values As Byte() = {2, 3, 6, 17, 19, 21, 35, 36, 58}
+        Dim index As Integer = 0
+        Dim nextByte = Function() As Byte
+                           Dim b As Byte = coded(index)
+                           index += 1
+                           If b <> 35 Then Return b
+                           index += 1
+                           Return values(escapes.IndexOf(ChrW(coded(index - 1))))
+                       End Function
+        Do While index < coded.Length
+            If coded(index) = 36 Then
+                index += 1
+                Dim value As Byte = nextByte()
+                Dim count As Byte = nextByte()
+                data.AddRange(Enumerable.Repeat(value, count))
+            Else
+                data.Add(nextByte())
+            End If
+        Loop
+        If data.Count <> size Then
+            Console.WriteLine("flash frame size {0} of {1} at {2:X6}", data.Count, size, address)
+            Return "%WFZ:NG"
+        End If
+        data.CopyTo(Flash, address)
+        Console.WriteLine("flash wrote {0} bytes at {1:X6}", size, address)
+        Return "%WFZ:OK"
+    End Function
 
 End Module
