@@ -164,7 +164,8 @@ Public Module TheProgram
         Dim lines As New List(Of String) From {";Serial_Load", "; " & processor}
         For n = 0 To records - 1
             Dim bytes As New List(Of Byte) From {16, CByte((n * 16) >> 8 And 255), CByte(n * 16 And 255), 0}
-            bytes.AddRange(Enumerable.Range(0, 16).Select(Function(i) CByte((n + i) And 255)))
+            Dim first = n
+            bytes.AddRange(Enumerable.Range(0, 16).Select(Function(i) CByte((first + i) And 255)))
             Dim sum = CByte((256 - bytes.Sum(Function(b) CInt(b)) Mod 256) Mod 256)
             If n = badRecord Then sum = CByte((sum + 1) And 255)
             bytes.Add(sum)
