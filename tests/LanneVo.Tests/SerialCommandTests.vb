@@ -118,6 +118,9 @@ Public Class SerialCommandTests
         file = IO.File.ReadAllText(saved)
         Assert.Contains("8101040723FF", file)
         Assert.Contains("Pixel Correction Save", file)
+        dlg = OpenSerialCommands()
+        Assert.Contains("Zoom Tele", OnUi(Function() dlg.cboCommandDescription.Items.Cast(Of String).ToArray()))
+        CloseSerialCommands(dlg)
     End Sub
 
     Private Shared Function PixelCorrection(ByVal model As String) As String
