@@ -6,15 +6,11 @@ Public Class CameraModuleLoadTests
 
     ''' <summary>S2 records of 16 bytes each at the given addresses, runs and escaped bytes included, then S8.</summary>
     Private Shared Function WriteFirmwareFile(ByVal name As String, ByVal addresses As Integer()) As String
-        Dim lines As New List(Of String) From {"S0030000FC"}
+        Dim lines As New List(Of String) From {SRecord(0, 0, {})}
         For Each address In addresses
-            Dim data As Byte() = {2, 3, 6, 17, 19, 21, 35, 36, 58, 0, 0, 0, 0, 0, CByte(address And 255), 255}
-            Dim bytes As New List(Of Byte) From {20, CByte(address >> 16), CByte(address >> 8 And 255), CByte(address And 255)}
-            bytes.AddRange(data)
-            bytes.Add(CByte(255 - (bytes.Sum(Function(b) CInt(b)) And 255)))
-            lines.Add("S2" & String.Concat(bytes.Select(Function(b) b.ToString("X2"))))
+            lines.Add(SRecord(2, address, {2, 3, 6, 17, 19, 21, 35, 36, 58, 0, 0, 0, 0, 0, CByte(address And 255), 255}))
         Next
-        lines.Add("S804000000FB")
+        lines.Add(SRecord(8, 0, {}))
         Dim path = LoadFilePath(name)
         IO.File.WriteAllLines(path, lines)
         Return path

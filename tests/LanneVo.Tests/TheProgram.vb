@@ -159,6 +159,16 @@ Public Module TheProgram
         Return IO.Path.Combine(folder, name)
     End Function
 
+    ''' <summary>A Motorola S-record of the type, with its address width, count and checksum.</summary>
+    Public Function SRecord(ByVal type As Integer, ByVal address As Integer, ByVal data As Byte()) As String
+        Dim addressBytes = If(type = 0 OrElse type = 9 OrElse type = 1, 2, If(type = 3 OrElse type = 7, 4, 3))
+        Dim bytes As New List(Of Byte) From {CByte(addressBytes + data.Length + 1)}
+        bytes.AddRange(BitConverter.GetBytes(address).Take(addressBytes).Reverse())
+        bytes.AddRange(data)
+        bytes.Add(CByte(255 - (bytes.Sum(Function(b) CInt(b)) And 255)))
+        Return "S" & type & String.Concat(bytes.Select(Function(b) b.ToString("X2")))
+    End Function
+
     ''' <summary>An Intel-hex serial load file: header, processor line, data records, EOF record.</summary>
     Public Function WriteHexFile(ByVal name As String, ByVal processor As String, ByVal records As Integer, Optional ByVal badRecord As Integer = -1) As String
         Dim lines As New List(Of String) From {";Serial_Load", "; " & processor}

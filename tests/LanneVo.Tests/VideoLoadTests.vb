@@ -4,15 +4,6 @@
 ''' </summary>
 Public Class VideoLoadTests
 
-    Private Shared Function SRecord(ByVal type As Integer, ByVal address As Integer, ByVal data As Byte()) As String
-        Dim addressBytes = If(type = 0 OrElse type = 9 OrElse type = 1, 2, If(type = 3 OrElse type = 7, 4, 3))
-        Dim bytes As New List(Of Byte) From {CByte(addressBytes + data.Length + 1)}
-        bytes.AddRange(BitConverter.GetBytes(address).Take(addressBytes).Reverse())
-        bytes.AddRange(data)
-        bytes.Add(CByte(255 - (bytes.Sum(Function(b) CInt(b)) And 255)))
-        Return "S" & type & String.Concat(bytes.Select(Function(b) b.ToString("X2")))
-    End Function
-
     ''' <summary>A *.flash file: the lines before, an S0 header naming the image, 3 S3 data records, S9, the lines after.</summary>
     Private Shared Function WriteFlashFile(ByVal name As String, ByVal header As String, ByVal before As String(), ByVal after As String()) As String
         Dim lines As New List(Of String)(before)
