@@ -128,6 +128,8 @@ Public Class frmInstructions
             .MultiSelect = False
             .SelectionMode = DataGridViewSelectionMode.FullRowSelect
             .VirtualMode = True
+            ' The columns are defined anew on each call, so a rebuild does not add a second set.
+            .Columns.Clear()
 
             ' Setup One
             Dim column As New DataGridViewTextBoxColumn()
@@ -1143,9 +1145,10 @@ NOTE:  Load is complete when power and tally LED light (purple).", "19200")
         ' again before this call.
         lblProduct.Text = "Load instructions for " & sSelectedProductName
 
-        ' Only the instruction text is reset here. Unlike Load, the baud rate in the status strip
-        ' keeps its previous value unless a row matches.
+        ' As in Load, the instruction text and the baud rate are reset, so a product with no
+        ' matching row shows neither the previous product's steps nor its baud rate.
         txtUserInstructions.Text = "Not available at this time"
+        SS_Status.Items.Item(0).Text = "" 'baud rate
 
         ' This reapplies the grid settings and rebinds the table. It also reads the file when
         ' present, but the next line replaces what it read.
@@ -1180,6 +1183,9 @@ NOTE:  Load is complete when power and tally LED light (purple).", "19200")
             Next ' product search
 
         End If
+
+        ' The part numbers follow the newly selected product as well.
+        LoadAssociatedPartNumbers() ' contruct and load associated part numbers of this product
 
         ' This repaints at once, since the method can be called while the form is already on
         ' screen.

@@ -87,8 +87,10 @@ Partial Public Class frmMain
                 MsgBox("Migrate Product table failed. (" & ex.Message & ") Application Terminated", MsgBoxStyle.Information, "LanneVo-MigrateProductsToolStripMenuItem_Click")
                 dtUpdate.Clear()
                 dtUpdate = Nothing
-                ' Leaves before the reset at the end of the sub, so on this path Start stays
-                ' disabled and the old grid stays bound.
+                ' Leaves before the reset at the end of the sub, so the old grid is unbound and
+                ' Start is enabled again here.
+                DGV_Old_Products.DataSource = Nothing
+                BtnStart.Enabled = True
                 Exit Sub
             End Try
 
@@ -315,7 +317,7 @@ Partial Public Class frmMain
                         SS_Status.Refresh()
 
                         'Set this flag if running on a rev 2 CCU CAT 5 Board
-                        If LastSerialResponse.ToUpper.Contains("_CCU_CAT5_REV_2_") And sLoadFile.ToUpper.Contains("_CCU_CAT5_REV_2_") Then
+                        If LastSerialResponse.ToUpper.Contains("_CCU_CAT5_REV_2_") Then
                             bRev2_CAT5_Firmware = True
                         End If
 

@@ -16,10 +16,13 @@ Partial Public Class frmMain
         If sPacket.Length > 0 Then
             Try
                 If SerialPortLoad.IsOpen = True Then
-                    ' Clearing both buffers and the last responses makes later replies belong to
-                    ' this block only. Any flow control byte still unread is dropped here too.
+                    ' The previous block is let finish going out. Clearing the input buffer and the
+                    ' last responses makes later replies belong to this block only. Any flow control
+                    ' byte still unread is dropped here too.
+                    Do While SerialPortLoad.BytesToWrite > 0
+                        Threading.Thread.Sleep(1)
+                    Loop
                     SerialPortLoad.DiscardInBuffer()
-                    SerialPortLoad.DiscardOutBuffer()
                     LastSerialResponse = ""
                     LastErrorResponse = ""
                     SerialPortLoad.Write(sPacket)
@@ -165,7 +168,10 @@ Partial Public Class frmMain
                 If bXOFF_Active = False Then
                     sRecord = GetFPGA_Block() 'get next record
                     If sRecord.Length > 0 Then
-                        WriteFPGA_Block(sRecord)
+                        If WriteFPGA_Block(sRecord) = False And sRecord.Trim.Length > 0 Then
+                            bLoadfailed = True
+                            Exit Do
+                        End If
 
                         ' The percentage uses the bytes sent before this block, so it lags by one
                         ' block. Example: 50000 of a 200000 byte file gives " 25% Complete".
@@ -191,9 +197,9 @@ Partial Public Class frmMain
                 My.Application.DoEvents()
             Loop
             Try
-                ' Success is decided only by reaching end of file, not by any reply from the
-                ' device.
-                If rdrLoadFile.EndOfStream Then
+                ' Success is decided only by reaching end of file with every block written, not by
+                ' any reply from the device.
+                If rdrLoadFile.EndOfStream And Not bLoadfailed Then
                     If rdrLoadFile IsNot Nothing Then
                         rdrLoadFile.Close()
                     End If
@@ -305,9 +311,7 @@ Partial Public Class frmMain
         SS_Status.Items(1).Text = Format(nHr, "00") & ":" & Format(nMin, "00") & ":" & Format(nSec, "00")
     End Sub
     ''' <summary>
-    ''' Each character is parsed as a decimal number, so only digits convert, each to two hex
-    ''' characters. Example: "59" gives "0509". A non-digit shows a message and returns the text
-    ''' built so far.
+    ''' Each character's code becomes two hex characters. Example: "59" gives "3539".
     ''' </summary>
     Public Function ConvertASCII_to_Hex(sData As String) As String
         Dim nIndex As Int32
@@ -315,10 +319,10 @@ Partial Public Class frmMain
         nIndex = 0
         Try
             For nIndex = 0 To sData.Length - 1 Step 1
-                If Convert.ToInt16(sData.Substring(nIndex, 1)) < 16 Then
+                If Asc(sData.Substring(nIndex, 1)) < 16 Then
                     sVal = sVal & "0"
                 End If
-                sVal = sVal & Convert.ToString(Hex(Convert.ToInt16(sData.Substring(nIndex, 1))))
+                sVal = sVal & Convert.ToString(Hex(Asc(sData.Substring(nIndex, 1))))
             Next nIndex
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -408,7 +412,7 @@ Partial Public Class frmMain
             For Each rgRow In dsDataPartNumberTable.Rows
                 If Not rgRow.Item(0).ToString.ToUpper = sPartNoPrev Then
                     CboPartNumbers.Items.Add(rgRow.Item(0).ToString)
-                    sPartNoPrev = rgRow.Item(0).ToString
+                    sPartNoPrev = rgRow.Item(0).ToString.ToUpper
                 End If
             Next
         Catch ex As Exception

@@ -650,13 +650,13 @@ RequestCanceled:
                             UpdateProgressStatus(" 0EF7 > 5A")
                             If SendPanasonic(sStartFirmwareWriteHead) = 0 Then
                                 If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
-                                    If sPayload.ToUpper.Contains("%WE:OK") = False Then
+                                    If sPayload.ToUpper.Contains("%WE:OK") Then
                                         UpdateProgressStatus("OK")
                                         UpdateProgressStatus(" 0EF8 > A5")
                                         If SendPanasonic(sStartFirmwareWriteFinalCheck) = 0 Then
                                             ' 0EF8 response 
                                             ReceiveCameraResponse(sPayload, 10, 10)
-                                            If sPayload.ToUpper.Contains("%WE:OK") = False Then
+                                            If sPayload.ToUpper.Contains("%WE:OK") Then
                                                 UpdateProgressStatus("OK")
                                                 Return 0
                                             End If

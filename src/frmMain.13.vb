@@ -202,9 +202,11 @@ Partial Public Class frmMain
                     End If
                 Else
                     UpdateProgressStatus("Timeout")
+                    SetParityMode = -1
                 End If
             Else
                 UpdateProgressStatus("Write Error")
+                SetParityMode = -1
             End If
         Else
             UpdateProgressStatus(".0408 > 00")
@@ -220,9 +222,11 @@ Partial Public Class frmMain
                     End If
                 Else
                     UpdateProgressStatus("Timeout")
+                    SetParityMode = -1
                 End If
             Else
                 UpdateProgressStatus("Write Error")
+                SetParityMode = -1
             End If
         End If
 
@@ -577,7 +581,7 @@ Partial Public Class frmMain
             End If
             If Not SerialPortLoad.IsOpen Then
                 ' An already open port is used with whatever settings it has.
-                If OpenCommunications(RBSanyo.Checked) <> 0 Then Return (-1) 'For now we use dealer mode
+                If OpenCommunications(RBSanyo.Checked) <> 0 Then srLoadFile.Close() : Return (-1) 'For now we use dealer mode
             End If
             'Process file
             While srLoadFile.EndOfStream = False
@@ -645,6 +649,7 @@ Partial Public Class frmMain
                                 End If
                                 bLoadAll01 = False
                                 UpdateProgressStatus("NG")
+                                srLoadFile.Close()
                                 Return (nResult)
                             Else
                                 bLoadAll01 = False
@@ -756,7 +761,7 @@ Write_Next_record:
         If OpenCommunications(False) = 0 Then
             If SendPanasonic(bPanasonicCommand) = 0 Then
                 If ReceiveCameraResponse(sResponce, 10, 10) = 0 Then
-                    If sResponce.ToUpper.Contains("%WE:OK") Then
+                    If sResponce.ToUpper.Contains("%RE:") Then
                         UpdateProgressStatus("Safe Mode")
                         Return (0)
                     End If

@@ -21,6 +21,7 @@ Partial Public Class frmMain
 		' -1 means the selected product was not found in the grid.
 		If nProductLoadSelectIndex = - 1 Then
 			MsgBox("Requested product not found", MsgBoxStyle.Information, "LanneVo-BtnStart_Click")
+			DisableForLoad(False)
 			Exit Sub
 		End If
 		
@@ -28,16 +29,19 @@ Partial Public Class frmMain
 		' so the running load is not stopped in this handler.
 		If BtnStart.Text = "Cancel" And nProductLoadSelectIndex > - 1 And Not bCommPortSelectError Then
             ' Both of these chips warn before a cancel, unless the factory skip flag is set. The
-            ' PIC24 part gets an extra power warning first. Answering No leaves the load running.
+            ' PIC24 part gets an extra power warning first. Answering No leaves the load running,
+            ' with the button enabled again so that it can still be cancelled.
             If (((DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "DSPIC33FJ256GP710") = True) Or ((DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "PIC24HJ256GP206A") = True)) And Not bFactorySkipDsPicCheck Then
                 If (DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "PIC24HJ256GP206A") = True Then
                     If MsgBox("WARNING: A reload is possible only if the camera power is not interrupted." & vbCrLf & " Power interruption will disable the system and requiring loading at the factory. Continue ?",  _
-                      MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
+                      MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
+                        BtnStart.Enabled = True
                         Exit Sub
                     End If
                 End If
                 If MsgBox("WARNING: Interrupting this product load will disable the system and requiring loading at the factory. Continue ?",  _
-                  MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
+                  MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
+                    BtnStart.Enabled = True
                     Exit Sub
                 End If
             End If
@@ -116,7 +120,7 @@ Partial Public Class frmMain
                 DisableForLoad(False)
                 Exit Sub
             Else
-                If DGV_Products.Rows(nProductLoadSelectIndex).Cells(6) Is Nothing AndAlso _
+                If DGV_Products.Rows(nProductLoadSelectIndex).Cells(6) IsNot Nothing AndAlso _
                 (DGV_Products.Rows(nProductLoadSelectIndex).Cells(6).Value = "Y") = True Then
                     If sLoadFilePath.ToLower.Contains("_v01") Or sLoadFilePath.ToLower.Contains("_v1") Or sLoadFilePath.ToLower.Contains("_v00") Then
                         MsgBox(CboProducts.Text + " Failed. Load file(" + sLoadFilePath + ") not valid low memory load file", MsgBoxStyle.Exclamation, "LanneVo-Start")
@@ -128,14 +132,14 @@ Partial Public Class frmMain
 		End If
 		lblLoadFileName.Text = DGV_Products.Rows(nProductLoadSelectIndex).Cells(1).Value
 		sLoadFilePath = DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value + "\" + lblLoadFileName.Text
-		nLoadFileLength = FileLen(sLoadFilePath)
-		lblPath.Text = (DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value)
-		lblDate.Text = FileDateTime(sLoadFilePath)
 		If Not System.IO.File.Exists(sLoadFilePath) = True Then
 			MsgBox(CboProducts.Text + " Failed. File does not exist", MsgBoxStyle.Exclamation, "LanneVo-BtnStart")
 			DisableForLoad(False)
 			Exit Sub
 		End If
+		nLoadFileLength = FileLen(sLoadFilePath)
+		lblPath.Text = (DGV_Products.Rows(nProductLoadSelectIndex).Cells(2).Value)
+		lblDate.Text = FileDateTime(sLoadFilePath)
         ' TI and ADSP parts open the port with the grid's cell 3 value and run to completion in
         ' StartTI_Load. The port is closed afterwards either way.
         If ((DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "TMS320C5535") = True) Or ((DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "ADSP-21479") = True) Or ((DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "ADSP-21489") = True) Then
@@ -165,7 +169,7 @@ Partial Public Class frmMain
 			rdrLoadFile = System.IO.File.OpenText(sLoadFilePath)
 		Catch eFileOpen As Exception
 			MsgBox(CboProducts.Text + " Failed. " + eFileOpen.Message, MsgBoxStyle.Exclamation, "LanneVo-BtnStart")
-			rdrLoadFile.Close()
+			If Not (rdrLoadFile Is Nothing) Then rdrLoadFile.Close()
 			DisableForLoad(False)
 			Exit Sub
 		End Try
@@ -422,6 +426,7 @@ Partial Public Class frmMain
 					End If
 				Catch exDev As Exception
 					MsgBox(CboProducts.Text + " Read Record failed :" + exDev.Message, MsgBoxStyle.Exclamation, "LanneVo-BtnStart")
+					rdrLoadFile.Close()
 					DisableForLoad(False)
 					Exit Sub
 				End Try
@@ -436,7 +441,7 @@ Partial Public Class frmMain
 				bVideoIDChecked = False
 				bVideoIDErrorChecked = False
 				SendFPGADataRecord(sTemp, bVideoIDChecked, bVideoIDErrorChecked)
-				
+				OldErrorTime = Now
 				Try
 					Do Until DateDiff(DateInterval.Second, OldErrorTime, Now) >= 5 'wait for a response
 						If SerialPortLoad.BytesToRead > 0 Then 'wait for response
@@ -579,7 +584,7 @@ Partial Public Class frmMain
 				bVideoIDChecked = False
 				bVideoIDErrorChecked = False
 				SendFPGADataRecord(sTemp, bVideoIDChecked, bVideoIDErrorChecked)
-				
+				OldErrorTime = Now
 				Try
 					Do Until DateDiff(DateInterval.Second, OldErrorTime, Now) >= 5 'wait for a response
 						If SerialPortLoad.BytesToRead > 0 Then 'wait for response

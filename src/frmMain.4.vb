@@ -38,6 +38,10 @@ Partial Public Class frmMain
         Catch ex As Exception
             MsgBox("Open serial communications failed. Error: " & ex.Message, MsgBoxStyle.Critical, "LanneVo-Set Load Mode")
             bCommPortSelectError = True
+            ' The buttons and menus disabled above are given back before leaving.
+            Me.BtnNewLoadFile.Enabled = True
+            Me.HelpToolStripMenuItem.Enabled = True
+            Me.FileToolStripMenuItem.Enabled = True
             Exit Sub
         End Try
 
@@ -63,7 +67,7 @@ Partial Public Class frmMain
                                 ' At least 10 characters are needed before Substring(8, 2) can be
                                 ' read.
                                 If ModSettings.LastSerialResponse.Length > 9 Then
-                                    If (ModSettings.LastSerialResponse.Substring(2, 2) = "41" Or ModSettings.LastSerialResponse.Substring(2, 2) = "42") And (ModSettings.LastSerialResponse.Substring(8, 2) = "51" Or ModSettings.LastSerialResponse.Substring(8, 2) = "51") Then
+                                    If (ModSettings.LastSerialResponse.Substring(2, 2) = "41" Or ModSettings.LastSerialResponse.Substring(2, 2) = "42") And (ModSettings.LastSerialResponse.Substring(8, 2) = "51" Or ModSettings.LastSerialResponse.Substring(8, 2) = "52") Then
                                         MsgBox("This CeilingView Camera Ready. Cycle camera power, select serial bootload file, the click start", MsgBoxStyle.Exclamation, "LanneVo-Set Load Mode")
                                         ' The button stays hidden even though the block at the end
                                         ' enables it again.

@@ -475,6 +475,7 @@ Partial Public Class frmMain
                     End If
                 ElseIf LastSerialResponse.ToUpper.Contains("E4") Then 'Transmission error
                     SS_Status.Items.Item(0).Text = LastSerialResponse
+                    bLoadfailed = True
                 Else 'Bad Response
                     SS_Status.Items.Item(0).Text = LastSerialResponse
                     bLoadfailed = True

@@ -101,7 +101,7 @@ Partial Public Class frmMain
                                 DGV_Products.Rows(nProductLoadSelectIndex).Cells(1).Value
 
                 ' If the file is missing, the labels stay blank, nLoadFileLength stays 0 and Start
-                ' stays disabled, but New Load File is still enabled below.
+                ' stays disabled, but New Load File is still enabled below when the port is usable.
                 If My.Computer.FileSystem.FileExists(sLoadFilePath) Then
                     nLoadFileLength = FileLen(sLoadFilePath)
                     lblLoadFileName.Text = DGV_Products.Rows(nProductLoadSelectIndex).Cells(1).Value
@@ -114,7 +114,7 @@ Partial Public Class frmMain
                     End If
                 End If
             End If
-            BtnNewLoadFile.Enabled = True
+            If bCommPortSelectError = False Then BtnNewLoadFile.Enabled = True 'Check for unable to config comm port error
         End If
 
     End Sub
@@ -650,6 +650,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 MsgBox("Check Load file failed. Error: " + ex.Message, MsgBoxStyle.Critical, "LanneVo-CheckLoadFile")
+                If Not (rdrLoadFile Is Nothing) Then rdrLoadFile.Close()
             End Try
         End If
 

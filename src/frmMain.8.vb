@@ -77,7 +77,7 @@ Partial Public Class frmMain
                                         Loop
 
                                         LastSerialResponse = ""
-                                    ElseIf LastSerialResponse = "190617" And actionResults.Contains("ClearVIEW HD-USB(Camera/Control)") = True Or actionResults.Contains("(Motor)") Then
+                                    ElseIf LastSerialResponse = "190617" And (actionResults.Contains("ClearVIEW HD-USB(Camera/Control)") = True Or actionResults.Contains("(Motor)")) Then
                                         SS_Status.Items.Item(0).Text = "Device load verified as exception"
                                         SS_Status.Refresh()
                                         tstamp = Now()
@@ -222,6 +222,7 @@ Partial Public Class frmMain
                                     SS_Status.Items.Item(0).Text = ""
                                     SS_Status.Refresh()
                                     SS_Status.Show()
+                                    If SerialPortLoad.BytesToRead > 0 Then bstatus = Receive_DataResponse(False)
 
                                 End If
 
@@ -555,9 +556,8 @@ Partial Public Class frmMain
                     End If
                     ncount += 1
                 End If
-                ' The deadline is measured from the start of the call, not from the last byte.
-                ' After the first second this no longer waits, so only bytes already buffered are
-                ' read.
+                ' The next byte is waited for up to a second after the last one.
+                tstamp = Now()
                 Do
                     If SerialPortLoad.BytesToRead Then Exit Do
                 Loop Until DateDiff(DateInterval.Second, tstamp, Now) >= 1

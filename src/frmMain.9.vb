@@ -61,8 +61,7 @@ Partial Public Class frmMain
 			SS_Status.Items(0).Text = "Read Failed: " + ex.Message
 			SS_Status.Refresh()
 			ModSettings.LastSerialResponse = "0" + TIMEOUT.ToString
-			' The timer is restarted on failure even when bReStartProcessTimer is False.
-			tmrProcess.Enabled = True
+			If bReStartProcessTimer Then tmrProcess.Enabled = True
 			Return False
 		End Try
 
@@ -387,7 +386,7 @@ Partial Public Class frmMain
 					System.Threading.Thread.Sleep(25)
 				End While
 				For nIndex = 0 To Size - 1 Step 1 'Write each byte to the port
-					SerialPortLoad.Write(Convert.ToChar(Data(nIndex)))
+					SerialPortLoad.Write(Data, nIndex, 1)
 					' Log text shows bytes as two-digit hex, with printable bytes shown as
 					' characters only in Panasonic mode. For example, 10 logs as "0A ".
 					If Data(nIndex) < 33 Or Data(nIndex) > 126 Or Not bPanasonicMode Then
@@ -459,7 +458,7 @@ Partial Public Class frmMain
 					If nByteRead < 33 Or nByteRead > 126 Or Not RBPanasonic.Checked Then
 						If nByteRead < 16 Then Data += "0"
 						Data += Hex(nByteRead)
-						sMsg += Data + " "
+						sMsg += Data.Substring(Data.Length - 2) + " "
 					Else
 						If RBPanasonic.Checked Then Data += Convert.ToChar(nByteRead)
 

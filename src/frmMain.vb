@@ -171,7 +171,7 @@ Partial Public Class frmMain
             If nProductLoadSelectIndex > -1 Then
                 ' Only this processor type in column 4 gets the warning on form close.
                 If DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "DSPIC33FJ256GP710" = True Then
-                    If MsgBox("WARNING: Interrupting this product load will disable the system and requiring loading at the factory. Continue ?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
+                    If MsgBox("WARNING: Interrupting this product load will disable the system and requiring loading at the factory. Continue ?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
                         ' Cancelling the close also skips saving settings and setting the exit
                         ' flags.
                         e.Cancel = True
@@ -203,7 +203,7 @@ Partial Public Class frmMain
                 ' Exit from the menu warns for both processor types, not only the one checked on
                 ' form close.
                 If DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "DSPIC33FJ256GP710" = True Or DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).Value = "PIC24HJ256GP206A" = True Then
-                    If MsgBox("WARNING: Interrupting this product load will disable the system and requiring loading at the factory. Continue ?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
+                    If MsgBox("WARNING: Interrupting this product load will disable the system and requiring loading at the factory. Continue ?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "LanneVo-Cancel") <> MsgBoxResult.Yes Then
                         Exit Sub
                     End If
                 End If

@@ -197,7 +197,7 @@ Public Class frmSerialCommands
                 txtReceiveData.Refresh()
 
                 'Keep reading responses from save GavelBand serial buffer until bytes to read 
-                If sData.Substring(2, 2) = "01" And Not Me.txtReceiveData.Text.ToUpper.Contains("0 51 FF") And Not Me.txtReceiveData.Text.ToUpper.Contains("0 61 41 FF") And Not Me.txtReceiveData.Text.ToUpper.Contains("0 60 02 FF") And Not Me.txtReceiveData.Text.ToUpper.Contains("0 60 03 FF") Then
+                If sData.Length > 3 AndAlso sData.Substring(2, 2) = "01" And Not Me.txtReceiveData.Text.ToUpper.Contains("0 51 FF") And Not Me.txtReceiveData.Text.ToUpper.Contains("0 61 41 FF") And Not Me.txtReceiveData.Text.ToUpper.Contains("0 60 02 FF") And Not Me.txtReceiveData.Text.ToUpper.Contains("0 60 03 FF") Then
                     'Pause until response complete or timeout:30 sec
                     StatusStripSerialCommand.Items.Item(0).Text = "Response still pending."
                     StatusStripSerialCommand.Refresh()
@@ -205,8 +205,8 @@ Public Class frmSerialCommands
                     Try
                         ' Polling blocks the UI thread until at least one byte is waiting or more
                         ' than 30 whole seconds pass. DateDiff counts whole seconds, so the wait
-                        ' can run nearly 31 seconds. Exceptions from the port are swallowed and
-                        ' the read below still runs.
+                        ' can run nearly 31 seconds. An exception from the port is shown and ends
+                        ' the send.
                         Do Until frmMain.SerialPortLoad.BytesToRead <> 0
                             If DateDiff(DateInterval.Second, tDelay, Now) > 30 Then
                                 StatusStripSerialCommand.Items.Item(0).Text = "Read Timeout."
@@ -215,6 +215,8 @@ Public Class frmSerialCommands
                             End If
                         Loop
                     Catch Exc As Exception
+                        StatusStripSerialCommand.Items.Item(0).Text = Exc.Message
+                        Exit Sub
                     End Try
                     txtReceiveData.Refresh()
                 End If
@@ -265,9 +267,8 @@ Public Class frmSerialCommands
     End Sub 'BtnSendData_Click
 
     Function MixedSerialCommand(ByVal sCommand As String) As Byte()
-        ' Indexes 0 to 80 exist. Index 0 is the length, so 80 payload bytes fit; a longer command
-        ' raises IndexOutOfRangeException, which is not caught here.
-        Dim ba(80) As Byte
+        ' Index 0 is the length; the payload never has more bytes than the command has characters.
+        Dim ba(sCommand.Length) As Byte
         Dim nIndex As Integer = 0
         Dim iBuffIndex As Integer = 1
 
@@ -456,11 +457,14 @@ Public Class frmSerialCommands
                         iCount = DGV_SerialCommands.RowCount
                         If IsHexNumeric(sData) = 0 Then
                             sData = sData.Replace(" ", "")
-                            ' An odd-length hex command is not stored, yet the fields below are
-                            ' still cleared and the table is marked changed. The stored command
-                            ' keeps its original spacing, not the compacted sData.
+                            ' An odd-length hex command is not stored; the fields are kept and the
+                            ' status strip says why. The stored command keeps its original spacing,
+                            ' not the compacted sData.
                             If sData.Length Mod 2 = 0 Then
                                 dsDataSerialCommandsTable.Rows.Add(New Object() {Me.cboCommandDescription.Text, Me.txtSendCommand.Text})
+                            Else
+                                StatusStripSerialCommand.Items.Item(0).Text = "Hex command needs an even number of digits"
+                                Exit Sub
                             End If
                         Else
                             sData = sData.Trim
@@ -976,7 +980,7 @@ Public Class frmSerialCommands
             ' Hex digits and Backspace pass, and other keys not listed are swallowed. Pasted text
             ' bypasses KeyPress.
             Case "0"c To "9"c, "a"c To "f"c, "A"c To "F"c, _
-             Chr(CInt(Val(System.Windows.Forms.Keys.Back))), Chr(CInt(Val(System.Windows.Forms.Keys.Delete)))
+             Chr(CInt(Val(System.Windows.Forms.Keys.Back)))
 
             Case Else
                 e.Handled = True
@@ -1002,20 +1006,20 @@ Public Class frmSerialCommands
                 ' Each byte pair of the model is limited to seven bits. For example, "05F4"
                 ' becomes "0574".
                 If Val("&h" & sUpperString) > 127 Then
-                    sUpperString = Hex(CLng(Val("&h" & sUpperString)) And 127)
+                    sUpperString = Hex(CLng(Val("&h" & sUpperString)) And 127).PadLeft(2, "0"c)
                     Me.txtModelID.Text = sUpperString & Me.txtModelID.Text.Trim.Substring(2, 2)
                 End If
                 'check lower
                 sLowerString = Me.txtModelID.Text.Trim.Substring(2, 2)
                 If Val("&h" & sLowerString) > 127 Then
-                    sLowerString = Hex(CLng(Val("&h" & sLowerString)) And 127)
+                    sLowerString = Hex(CLng(Val("&h" & sLowerString)) And 127).PadLeft(2, "0"c)
                     Me.txtModelID.Text = Me.txtModelID.Text.Trim.Substring(0, 2) & sLowerString
                 End If
             Case 3
                 'check lower
                 sLowerString = Me.txtModelID.Text.Trim.Substring(1, 2)
                 If Val("&h" & sLowerString) > 127 Then
-                    sLowerString = Hex(CLng(Val("&h" & sLowerString)) And 127)
+                    sLowerString = Hex(CLng(Val("&h" & sLowerString)) And 127).PadLeft(2, "0"c)
                     Me.txtModelID.Text = Me.txtModelID.Text.Trim.Substring(0, 1) & sLowerString
                 End If
             Case 2

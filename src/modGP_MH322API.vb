@@ -600,8 +600,7 @@ Module modGP_MH322API
 		Dim ReceiveData As String
 		' Sums the bytes of every S2 record, counting each address with no data as 255 from
 		' StartAddress on, and pads up to EndAddress at each S8 record. Unlike
-		' CalculateBlockChecksum, it keeps reading after S8, does not stop at EndAddress, and
-		' reads data from character 11.
+		' CalculateBlockChecksum, it keeps reading after S8 and does not stop at EndAddress.
 		Dim ByteCount As Integer
 		Dim CurrentAddress As UInteger
 		Dim DataCount As UInteger
@@ -671,7 +670,7 @@ Module modGP_MH322API
 						
 						'loop through data bytes - adding each data byte
 						For ByteCounter = 0 To ByteCount - 1
-							TempBytes = ReceiveData.Substring(11 + (ByteCounter * 2), 2)
+							TempBytes = ReceiveData.Substring(AS_CALCULATE_CHECKSUM + (ByteCounter * 2), 2)
 							If TempBytes Like "*[!0-9A-Fa-f]*" Then
 								frmMain.SS_Status.Items(0).Text = "Load file currupted-Bad count, load aborted"
 								.Close()
@@ -781,8 +780,10 @@ Module modGP_MH322API
 							End If
 							
 							
-							If CurrentAddress + ByteCount >= EndAddress Then
-								ByteCount = CurrentAddress + ByteCount - EndAddress
+							' A record that reaches past EndAddress counts only its bytes up to and
+							' including EndAddress.
+							If CurrentAddress + ByteCount > EndAddress Then
+								ByteCount = EndAddress - CurrentAddress + 1
 							End If
 							
 							

@@ -39,6 +39,7 @@ Public Class ProductTableTests
         Click(main.InstructionsToolStripMenuItem)
         SelectProduct("ClearVIEW HD-18(Video)")
         Assert.Equal("57600,8,N,1", OnUi(Function() dlg.SS_Status.Items(0).Text))
+        Assert.Equal(3, OnUi(Function() dlg.DGV_Instructions.Columns.Count))
         Assert.Equal(1, OnUi(Function() Application.OpenForms.OfType(Of LanneVo.frmInstructions).Count(Function(f) f.Visible)))
         OnUi(Sub() dlg.Close())
         WaitClosed(dlg)
@@ -79,6 +80,11 @@ Public Class ProductTableTests
         ChooseFile("previous product list", olderFile)
         Answer("Unable to Read Old Product table", "OK")
         Assert.Equal("hotshot_v3.hex", ProductRow("Hot-Shot")(1))
+
+        ' After a migration no product is selected, yet Start is enabled: pressing it gives the form back.
+        Click(main.BtnStart)
+        Answer("Requested product not found", "OK")
+        WaitUntil(Function() OnUi(Function() main.CboProducts.Enabled AndAlso main.GroupBox1.Enabled))
     End Sub
 
 End Class

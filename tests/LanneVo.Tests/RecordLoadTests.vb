@@ -39,6 +39,37 @@ Public Class RecordLoadTests
     End Sub
 
     <Fact>
+    Public Sub AMotorThatDoesNotConfirmItsLoadTypeIsRefused()
+        Dim row = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "ClearVIEW HD-20(Motor)")
+        Try
+            row("LoadType") = "HD20"
+            SelectLoadFile("ClearVIEW HD-20(Motor)", WriteHexFile("motor_HD20.hex", "HD20 PIC18F67K22", 2))
+            Using device As New DeviceStandIn("record", "HD30")
+                Assert.Equal("Load Failed: Requested load file not compatible.", RunLoad())
+                Assert.True(device.Printed("directive ;HD20"))
+                Assert.False(device.Printed("loaded"))
+            End Using
+        Finally
+            row("LoadType") = ""
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ALowMemoryProductRefusesAFirstVersionFile()
+        Dim main = TheProgram.Main()
+        Dim row = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "AutoPresenter")
+        Try
+            row("LowMemConvert") = "Y"
+            SelectLoadFile("AutoPresenter", WriteHexFile("control_v01.hex", "DSPIC33FJ256GP710", 2))
+            Click(main.BtnStart)
+            Answer("not valid low memory load file", "OK")
+            WaitUntil(Function() OnUi(Function() main.GroupBox1.Enabled))
+        Finally
+            row("LowMemConvert") = ""
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WithNoDeviceOnTheLineTheLoadEndsInATimeout()
         SelectLoadFile("AutoPresenter", WriteHexFile("control.hex", "DSPIC33FJ256GP710", 2))
         Assert.Equal("Load Failed: Device communication timeout", RunLoad())
@@ -68,6 +99,9 @@ Public Class RecordLoadTests
             WaitUntil(Function() OnUi(Function() main.BtnStart.Text = "Cancel" AndAlso main.PBLoadProgress.Value > 0))
             Click(main.ExitToolStripMenuItem)
             Answer("Interrupting this product load", "No")
+            Click(main.BtnStart)
+            Answer("camera power is not interrupted", "No")
+            WaitUntil(Function() OnUi(Function() main.BtnStart.Enabled))
             Click(main.BtnStart)
             Answer("camera power is not interrupted", "Yes")
             Answer("Interrupting this product load", "Yes")

@@ -53,6 +53,8 @@ Public Class SerialCommandTests
             Assert.True(camera.Printed("text AB"))
             TypeCommand(dlg, "", "hello")
             Assert.Contains("hello", Send(dlg))
+            TypeCommand(dlg, "", "0D")
+            Assert.Equal("0D ", Send(dlg))
             CloseSerialCommands(dlg)
             Assert.True(OnUi(Function() main.Visible))
         End Using
@@ -154,6 +156,12 @@ Public Class SerialCommandTests
         Dim main = TheProgram.Main()
         SelectProduct("CeilingVIEW(HD / SD)")
         Assert.True(OnUi(Function() main.BtnSetLoadMode.Visible))
+        Dim port = LanneVo.ModSettings.CommPort
+        LanneVo.ModSettings.CommPort = "/dev/ttyUSB-none"
+        Click(main.BtnSetLoadMode)
+        Answer("Open serial communications failed", "OK")
+        LanneVo.ModSettings.CommPort = port
+        WaitUntil(Function() OnUi(Function() main.FileToolStripMenuItem.Enabled AndAlso main.HelpToolStripMenuItem.Enabled AndAlso main.BtnNewLoadFile.Enabled))
         Using camera As New DeviceStandIn("visca", "CeilingVIEW")
             Click(main.BtnSetLoadMode)
             Answer("Camera Ready", "OK")

@@ -31,6 +31,15 @@ Public Class VideoLoadTests
             Click(main.BtnStart)
             Assert.Contains("Hardware requires '*_1P8*.flash' version", Answer("verification Failed", "OK"))
         End Using
+        ' Records garbled on the line: the board answers each with a transmission error.
+        Dim garbled = WriteFlashFile("garbled_3P3.flash", "HD18_VIDEO_3P3", {}, {})
+        IO.File.WriteAllLines(garbled, IO.File.ReadAllLines(garbled).Select(Function(l) l.Substring(0, l.Length - 2) & (Convert.ToInt32(l.Substring(l.Length - 2), 16) Xor 1).ToString("X2")))
+        SelectLoadFile("ClearVIEW HD-18(Video)", garbled)
+        Using device As New DeviceStandIn("fpga", "HD18_VIDEO_3P3")
+            Assert.Equal("Load Failed", RunLoad())
+            Assert.True(device.Printed("refused"))
+            Assert.False(device.Printed("flash updated"))
+        End Using
     End Sub
 
     <Fact>
@@ -79,6 +88,12 @@ Public Class VideoLoadTests
         End Using
         Using device As New DeviceStandIn("video", "QCU_CCU_WL_V1.0")
             Assert.Equal("Failed. Video Load Mismatch, Load Failed", RunLoad())
+        End Using
+        Using device As New DeviceStandIn("video", "QCU_CCU_CAT5_REV_2_V1.0")
+            Click(TheProgram.Main().BtnStart)
+            Answer("REV02 hardware requires QCU CAT5 REV02 firmware", "OK")
+            WaitUntil(Function() OnUi(Function() TheProgram.Main().BtnStart.Text = "Start" AndAlso TheProgram.Main().GroupBox1.Enabled))
+            Assert.False(device.Printed("section"))
         End Using
     End Sub
 
