@@ -82,6 +82,7 @@ Public Class ProductTableTests
         Assert.Equal("hotshot_v3.hex", ProductRow("Hot-Shot")(1))
 
         ' After a migration no product is selected, yet Start is enabled: pressing it gives the form back.
+        WaitUntil(Function() OnUi(Function() main.BtnStart.Enabled))
         Click(main.BtnStart)
         Answer("Requested product not found", "OK")
         WaitUntil(Function() OnUi(Function() main.CboProducts.Enabled AndAlso main.GroupBox1.Enabled))
