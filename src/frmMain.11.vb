@@ -16,13 +16,14 @@ Partial Public Class frmMain
         If sPacket.Length > 0 Then
             Try
                 If SerialPortLoad.IsOpen = True Then
-                    ' The previous block is let finish going out. Clearing the input buffer and the
-                    ' last responses makes later replies belong to this block only. Any flow control
-                    ' byte still unread is dropped here too.
+                    ' The previous block is let finish going out before the buffers are cleared.
+                    ' Clearing both buffers and the last responses makes later replies belong to
+                    ' this block only. Any flow control byte still unread is dropped here too.
                     Do While SerialPortLoad.BytesToWrite > 0
                         Threading.Thread.Sleep(1)
                     Loop
                     SerialPortLoad.DiscardInBuffer()
+                    SerialPortLoad.DiscardOutBuffer()
                     LastSerialResponse = ""
                     LastErrorResponse = ""
                     SerialPortLoad.Write(sPacket)
