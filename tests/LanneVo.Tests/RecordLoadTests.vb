@@ -40,6 +40,7 @@ Public Class RecordLoadTests
 
     <Fact>
     Public Sub AMotorThatDoesNotConfirmItsLoadTypeIsRefused()
+        TheProgram.Main()
         Dim row = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "ClearVIEW HD-20(Motor)")
         Try
             row("LoadType") = "HD20"
