@@ -86,12 +86,13 @@ Public Class CameraModuleLoadTests
         TheProgram.Main()
         ' 16 bytes of 1 at &H40010, then 16 bytes of 2 at &HEFFF0 of which 12 lie up to &HEFFFB.
         Dim path = LoadFilePath("range.s")
-        IO.File.WriteAllLines(path, {SRecord(2, &H40010, Enumerable.Repeat(CByte(1), 16).ToArray()), SRecord(2, &HEFFF0, Enumerable.Repeat(CByte(2), 16).ToArray()), SRecord(8, 0, {})})
+        Dim first = SRecord(2, &H40010, Enumerable.Repeat(CByte(1), 16).ToArray())
+        IO.File.WriteAllLines(path, {first, SRecord(2, &HEFFF0, Enumerable.Repeat(CByte(2), 16).ToArray()), SRecord(8, 0, {})})
         Dim blank As Integer = (&HEFFFB - &H40000 + 1 - 28) * 255
         Dim sum As Integer = 0
         Assert.Equal(0, OnUi(Function() LanneVo.modGP_MH322API.CalculateBlockChecksum(path, &H40000, &HEFFFB, sum)))
         Assert.Equal(blank + 16 + 12 * 2, sum)
-        IO.File.WriteAllLines(path, {SRecord(2, &H40010, Enumerable.Repeat(CByte(1), 16).ToArray()), SRecord(8, 0, {})})
+        IO.File.WriteAllLines(path, {first, SRecord(8, 0, {})})
         Dim sumAA As UInteger = 0
         Assert.Equal(0, OnUi(Function() LanneVo.modGP_MH322API.CalculateBlockChecksumAA(path, &H40000, &HEFFFB, sumAA)))
         Assert.Equal(CUInt((&HEFFFB - &H40000 + 1 - 16) * 255 + 16), sumAA)

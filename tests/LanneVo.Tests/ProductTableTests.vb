@@ -3,10 +3,6 @@
 ''' </summary>
 Public Class ProductTableTests
 
-    Private Function ProductRow(ByVal product As String) As DataRow
-        Return LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = product)
-    End Function
-
     <Fact>
     Public Sub APartNumberListsTheProductsOfItsGroup()
         Dim main = TheProgram.Main()

@@ -41,7 +41,7 @@ Public Class RecordLoadTests
     <Fact>
     Public Sub AMotorThatDoesNotConfirmItsLoadTypeIsRefused()
         TheProgram.Main()
-        Dim row = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "ClearVIEW HD-20(Motor)")
+        Dim row = ProductRow("ClearVIEW HD-20(Motor)")
         Try
             row("LoadType") = "HD20"
             SelectLoadFile("ClearVIEW HD-20(Motor)", WriteHexFile("motor_HD20.hex", "HD20 PIC18F67K22", 2))
@@ -58,7 +58,7 @@ Public Class RecordLoadTests
     <Fact>
     Public Sub ALowMemoryProductRefusesAFirstVersionFile()
         Dim main = TheProgram.Main()
-        Dim row = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "AutoPresenter")
+        Dim row = ProductRow("AutoPresenter")
         Try
             row("LowMemConvert") = "Y"
             SelectLoadFile("AutoPresenter", WriteHexFile("control_v01.hex", "DSPIC33FJ256GP710", 2))

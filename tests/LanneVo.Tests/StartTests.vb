@@ -59,7 +59,7 @@ Public Class StartTests
         Dim folder = IO.Path.Combine(UserDirectory, "loads")
         IO.Directory.CreateDirectory(folder)
         IO.File.WriteAllText(IO.Path.Combine(folder, "control.hex"), ":00000001FF" & vbCrLf)
-        Dim row = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "TrackVIEW")
+        Dim row = ProductRow("TrackVIEW")
         row(1) = "control.hex"
         row(2) = folder
         OnUi(Sub()
@@ -70,7 +70,7 @@ Public Class StartTests
         Assert.Equal(folder, OnUi(Function() main.lblPath.Text))
         Assert.NotEqual("", OnUi(Function() main.lblDate.Text))
         Assert.True(OnUi(Function() main.BtnStart.Enabled AndAlso main.BtnNewLoadFile.Enabled))
-        LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = "ControlVIEW XHD")(1) = ""
+        ProductRow("ControlVIEW XHD")(1) = ""
         OnUi(Sub() main.CboProducts.SelectedItem = "ControlVIEW XHD")
         Assert.Equal("", OnUi(Function() main.lblLoadFileName.Text))
         Assert.False(OnUi(Function() main.BtnStart.Enabled))

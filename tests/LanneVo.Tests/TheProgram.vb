@@ -114,10 +114,15 @@ Public Module TheProgram
         Return OnUi(Function() mMain.SS_Status.Items(0).Text)
     End Function
 
+    ''' <summary>The product's row of the running program's product table.</summary>
+    Public Function ProductRow(ByVal product As String) As DataRow
+        Return LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = product)
+    End Function
+
     ''' <summary>Shows the product in its category and selects it.</summary>
     Public Sub SelectProduct(ByVal product As String)
         Started()
-        Dim system = LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = product)(7).ToString
+        Dim system = ProductRow(product)(7).ToString
         Dim radio = If(system = "Y", mMain.rbtnCamera, If(system = "2", mMain.rbtnAudio, If(system = "D", mMain.rBbtnDiscontinued, mMain.rbtnControl)))
         OnUi(Sub()
                  radio.Checked = True

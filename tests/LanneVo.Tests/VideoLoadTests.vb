@@ -79,6 +79,7 @@ Public Class VideoLoadTests
 
     <Fact>
     Public Sub ACcuCat5LoadSendsTheMatchingSectionAndAWirelessBoardIsAMismatch()
+        Dim main = TheProgram.Main()
         Dim path = WriteFlashFile("QCU_CCU_CAT5_T_V2.flash", "QCU_CCU_CAT5_T", {SRecord(0, 0, Text.Encoding.ASCII.GetBytes("CCU")), "LGOOD"}, {})
         SelectLoadFile("Quick-Connect CCU CAT-5(Video)", path)
         Using device As New DeviceStandIn("video", "QCU_CCU_CAT5_T_V2.0")
@@ -90,9 +91,9 @@ Public Class VideoLoadTests
             Assert.Equal("Failed. Video Load Mismatch, Load Failed", RunLoad())
         End Using
         Using device As New DeviceStandIn("video", "QCU_CCU_CAT5_REV_2_V1.0")
-            Click(TheProgram.Main().BtnStart)
+            Click(main.BtnStart)
             Answer("REV02 hardware requires QCU CAT5 REV02 firmware", "OK")
-            WaitUntil(Function() OnUi(Function() TheProgram.Main().BtnStart.Text = "Start" AndAlso TheProgram.Main().GroupBox1.Enabled))
+            WaitUntil(Function() OnUi(Function() main.BtnStart.Text = "Start" AndAlso main.GroupBox1.Enabled))
             Assert.False(device.Printed("section"))
         End Using
     End Sub
