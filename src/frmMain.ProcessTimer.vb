@@ -34,7 +34,7 @@ Partial Public Class frmMain
                 nSerialPortResponseCode = Convert.ToInt16(LastSerialResponse.Substring(0, 2))
                 LastSerialResponse = LastSerialResponse.Substring(2)
                 Select Case nSerialPortResponseCode
-                    Case 6 'A - ACKNOWLEDGE
+                    Case ACK 'A - ACKNOWLEDGE
                         ' At this point the bar shows the size before the current record is added.
                         PBLoadProgress.Value = nLoadedFileSize
                         PnlStatus.BackColor = Color.Green
@@ -72,13 +72,13 @@ Partial Public Class frmMain
                             Exit Select
                         End If
                         SendNextRecord()
-                    Case 19 'S - XOFF
+                    Case XOFF 'S - XOFF
                         PnlStatus.BackColor = Color.Red
                         PnlStatus.Refresh()
                         bXOFF_Active = True
                         ' The receive timer runs only while XOFF is active. XON and NAK stop it.
                         TmrReceive.Enabled = True 'Start the receive timer
-                    Case 17 'Q - XON
+                    Case XON 'Q - XON
                         PnlStatus.BackColor = Color.White
                         PnlStatus.Refresh()
                         bXOFF_Active = False
@@ -93,7 +93,7 @@ Partial Public Class frmMain
                             If bFirmwareTransferComplete Then Exit Select
                             SendNextRecord()
                         End If
-                    Case 27 'BREAK
+                    Case ESC 'BREAK
                         bACK_Received = False
                         bXOFF_Active = False
                         'Resend Last Loaded Record
@@ -110,11 +110,11 @@ Partial Public Class frmMain
                         lblDate.Refresh()
                         sDataRecord = ""
                         SendNextRecord()
-                    Case 255 'FF - 87
+                    Case DNE 'FF - 87
                         PnlStatus.BackColor = Color.MidnightBlue
                         PnlStatus.Refresh()
                         bFirmwareTransferComplete = True
-                    Case 7 'NAK or NACK
+                    Case TIMEOUT 'NAK or NACK
                         TmrReceive.Enabled = False 'Stop the receive timer
                         If bXOFF_Active = True And sDataRecord(0) <> ":" Then sDataRecord = "" 'Start over if XOFF is running
                         PnlStatus.BackColor = Color.Violet

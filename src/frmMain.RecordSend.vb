@@ -243,7 +243,7 @@ Partial Public Class frmMain
 
                                 End If
                                 'check if response is ack
-                                If LastSerialResponse.Contains("06") = False Then LastSerialResponse += "0" + 6.ToString + XON.ToString
+                                If LastSerialResponse.Contains("06") = False Then LastSerialResponse += "0" + ACK.ToString + XON.ToString
 
 
                                 TmrReceive.Enabled = False
@@ -270,7 +270,7 @@ Partial Public Class frmMain
                                     'incorrect rec0 open load file, save current record,  send serial load command
                                 Else   'not expecting ";" if record  0 
                                     'end of all records, send dummy to cause ACK type response
-                                    LastSerialResponse = XON.ToString + "0" + 6.ToString + XOFF.ToString
+                                    LastSerialResponse = XON.ToString + "0" + ACK.ToString + XOFF.ToString
                                     'restart timer for response from last rec
                                     tmrProcess.Enabled = True
                                     Return True
@@ -311,7 +311,7 @@ Partial Public Class frmMain
                                 End If
                                 'response should be 0 since this initializes boot from code
                                 If DGV_Products.Rows.Item(nProductLoadSelectIndex).Cells(0).Value = "Controlview xhd" Or DGV_Products.Rows.Item(nProductLoadSelectIndex).Cells(0).Value = "AutoPresenter" Then
-                                    If LastSerialResponse.Contains("06") = False Then LastSerialResponse = XON.ToString + "0" + 6.ToString + XOFF.ToString
+                                    If LastSerialResponse.Contains("06") = False Then LastSerialResponse = XON.ToString + "0" + ACK.ToString + XOFF.ToString
                                     bstatus = True
                                 End If
                                 'restart timer only if a response was expected, don't restart timer if waiting for second response
@@ -319,7 +319,7 @@ Partial Public Class frmMain
                                 Return bstatus
                             Else
                                 'end of all records, send dummy to cause ACK type response
-                                LastSerialResponse = XON.ToString + "0" + 6.ToString + XOFF.ToString
+                                LastSerialResponse = XON.ToString + "0" + ACK.ToString + XOFF.ToString
                                 'restart timer for response from last rec
                                 tmrProcess.Enabled = True
                                 Return True
@@ -328,7 +328,7 @@ Partial Public Class frmMain
 
                         ElseIf sDataRecord(0) = ";" Then
                             'end of all records, send dummy to cause ACK type response
-                            LastSerialResponse = XON.ToString + "0" + 6.ToString + XOFF.ToString
+                            LastSerialResponse = XON.ToString + "0" + ACK.ToString + XOFF.ToString
                             'restart timer for response from last rec
                             tmrProcess.Enabled = True
                             Return True
@@ -363,7 +363,7 @@ Partial Public Class frmMain
             End If
 
         ElseIf sDataRecord.Length > 0 AndAlso (sDataRecord(0) = ";" Or sDataRecord(0) = ";") Then
-            LastSerialResponse = XON.ToString + "0" + 6.ToString + XOFF.ToString
+            LastSerialResponse = XON.ToString + "0" + ACK.ToString + XOFF.ToString
             TmrReceive.Enabled = True
             Return (True)
 

@@ -362,14 +362,14 @@ Partial Public Class frmMain
                 SS_Status.Items.Item(0).Text = " Please Wait.. Installing Firmware"
                 SS_Status.Refresh()
                 dTimeoutStart = Now
-                ' Failure is preset, so only an ACK (Chr(6)) within 240 seconds clears it. Timing
+                ' Failure is preset, so only an ACK (Chr(ACK)) within 240 seconds clears it. Timing
                 ' out or reading any other character leaves the load marked failed.
                 bLoadfailed = True
                 While DateDiff(DateInterval.Second, dTimeoutStart, Now) < 240
                     If SerialPortLoad.BytesToRead > 0 Then
                         LastSerialResponse = Convert.ToChar(SerialPortLoad.ReadChar).ToString
                         ' Returning here skips the "Firmware Load Failed" text set after the loop.
-                        If LastSerialResponse.Substring(0, 1) = Chr(6) Then
+                        If LastSerialResponse.Substring(0, 1) = Chr(ACK) Then
                             SS_Status.Items.Item(0).Text = "Firmware Load and Install Successful"
                             Me.Text = MyExeName & " 100% Complete"
                             Me.Refresh()
@@ -431,7 +431,7 @@ Partial Public Class frmMain
                     If bWaitResponse Then
                         If ReadTiBlockResponse(nMaxWaitTime) Then
                             If LastSerialResponse.Length > 0 Then
-                                If LastSerialResponse.Substring(0, 1) = Chr(6) Then
+                                If LastSerialResponse.Substring(0, 1) = Chr(ACK) Then
                                     PnlStatus.BackColor = Color.White
                                     PnlStatus.Refresh()
                                     Return (-1)

@@ -89,7 +89,7 @@ Partial Public Class frmMain
 
 #End Region
 
-#Region " Baud Rate Constants "
+#Region " Control Code Constants "
 
     ''' <summary>
     ''' These are the standard ASCII control codes, so received bytes can be compared with them
