@@ -323,7 +323,7 @@ Partial Public Class frmMain
                 If Asc(sData.Substring(nIndex, 1)) < 16 Then
                     sVal = sVal & "0"
                 End If
-                sVal = sVal & Convert.ToString(Hex(Asc(sData.Substring(nIndex, 1))))
+                sVal = sVal & Hex(Asc(sData.Substring(nIndex, 1)))
             Next nIndex
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -118,7 +118,6 @@ Partial Public Class frmMain
         Dim nEndRet As Integer = 0
         Dim nFirmwareEERomRecCnt As Integer = 0
         Dim nDefinitionRecCnt As Integer = 0
-        Dim ScheckMode() As Byte = {128, 25, 1, 0, 4, 0, 8, 90, DNE}
 
         ' Set the toolbar button.
         BtnStart.Enabled = False

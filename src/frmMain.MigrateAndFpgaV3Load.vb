@@ -263,9 +263,7 @@ Partial Public Class frmMain
         Dim bBusyFlag As Boolean = False
         Dim nVerifyCheckPoint As Integer = 0
         Dim nVerifyRecord As Integer = 0
-        Dim nVerifyAcivateCheckPoint As Integer = 0
         Dim nCurrentFileAddress As Integer = 0
-        Dim dStartTime As DateTime = Now()
 
         bUserCancel = False
 

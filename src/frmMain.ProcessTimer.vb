@@ -27,7 +27,6 @@ Partial Public Class frmMain
             ' A product whose column 4 contains FPGA uses the text prompt exchange below instead
             ' of the numeric reply codes.
             If DGV_Products.Rows(nProductLoadSelectIndex).Cells(4).FormattedValue.ToString.ToUpper.Contains("FPGA") = False Then
-                Dim nFirmwareresponse As String = LastSerialResponse.Substring(0, 2)
                 ' The reply starts with a two-digit decimal code, e.g. "06" gives 6. Only those
                 ' two characters are removed, so several queued replies are handled one per tick.
                 ' Non-digit characters make Convert.ToInt16 throw.

@@ -35,8 +35,7 @@ Partial Public Class frmMain
                         End If
 
                         If Len(lExpectedInfo) > 0 Then
-                            Dim sstatus As Boolean = GetLoadFileVerification(sLoadFilePath, lExpectedInfo)
-                            If sstatus = False Then
+                            If GetLoadFileVerification(sLoadFilePath, lExpectedInfo) = False Then
                                 'load file is not compatible. Stop load
                                 sLoadFailureReason = "Requested load file not compatible."
                                 bLoadfailed = True

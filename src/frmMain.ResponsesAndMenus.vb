@@ -278,7 +278,6 @@ Partial Public Class frmMain
 		'I=Systemstatus online.<cr><lf>
 		'S3 Load Format 
 		'S3 Load Format requires sending 7747(Max 63 characters of 4444444A4444A444A44444A(26 Checksum)CRLF)
-		Dim nX As Integer
 
 		SS_Status.Items(0).Text = ""
 		nSendRetryCount = 0
@@ -329,7 +328,6 @@ Partial Public Class frmMain
 		'I=Systemstatus online.<cr><lf>
 		'S3 Load Format 
 		'S3 Load Format requires sending 7747(Max 63 characters of 4444444A4444A444A44444A(26 Checksum)CRLF)
-		Dim nX As Integer
 
 		SS_Status.Items(0).Text = ""
 		nSendRetryCount = 0

@@ -120,18 +120,14 @@ Partial Public Class frmMain
         End If
     End Sub
     Private Sub StartTI_Load(ByVal sLoadFilePath As String)
-        Dim sFirmwareSendBlock As String = ""
         Dim sTransferBlock As String = ""
         Dim dTimeoutStart As DateTime = Now
         Dim nELapseTime As Integer = 0
         Dim nTotalAddress As ULong = 0
-        Dim nFirmwareSendSize As ULong = 0
         Dim sFirmwareLoadCmd As String = ""
         Dim nOutputChar As Integer = 0
         Dim nBlockCount As Integer = 0
         Dim ELapseTime As DateTime = Now
-        Dim nELapseHour As Long = 0
-        Dim nELapseMin As Long = 0
         Dim nELapseSec As Long = 0
         Dim nInstallHour As Long = 0
         Dim nInstallMin As Long = 0
@@ -457,9 +453,7 @@ Partial Public Class frmMain
     End Function
     Private Function ReadTiResponse(Optional ByVal nMaxWaitSeconds As Integer = 5) As Boolean
         Dim StartTime As DateTime = Now
-        Dim sPressPrompt As String = ""
         Dim tmpString As String = ""
-        Dim ErrorCount As Integer = 0
 
         Try
             pnlWait.BackColor = Color.Red
@@ -477,7 +471,7 @@ Partial Public Class frmMain
             While SerialPortLoad.BytesToRead > 0
                 ' Unlike ReadTiBlockResponse, this drains every byte already buffered into
                 ' LastSerialResponse.
-                tmpString = CChar(Convert.ToChar(SerialPortLoad.ReadChar())).ToString
+                tmpString = Convert.ToChar(SerialPortLoad.ReadChar()).ToString
                 LastSerialResponse &= tmpString
             End While
             Return (True)
@@ -490,9 +484,7 @@ Partial Public Class frmMain
     End Function
     Private Function ReadTiBlockResponse(Optional ByVal nMaxWaitSeconds As Integer = 5) As Boolean
         Dim StartTime As DateTime = Now
-        Dim sPressPrompt As String = ""
         Dim tmpString As String = ""
-        Dim ErrorCount As Integer = 0
 
         Try
             pnlWait.BackColor = Color.Red
@@ -507,7 +499,7 @@ Partial Public Class frmMain
             StartTime = Now
             ' Only one character is read, the ACK or NAK for the block just written. Anything
             ' after it is discarded by the next WriteTiBlock.
-            tmpString = CChar(Convert.ToChar(SerialPortLoad.ReadChar())).ToString
+            tmpString = Convert.ToChar(SerialPortLoad.ReadChar()).ToString
             LastSerialResponse &= tmpString
             Return (True)
         Catch ex As Exception

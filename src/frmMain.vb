@@ -20,7 +20,6 @@ Partial Public Class frmMain
     ''' </summary>
     Dim nProductLoadSelectIndex As Integer = -1
     Dim sFirstRecord As String = ""
-    Dim sHoldFirstRecord As String = ""
     Dim bFirstRecord As Boolean = True
 
     Dim sDataRecord As String = ""
@@ -33,10 +32,7 @@ Partial Public Class frmMain
     Dim bXOFF_Active As Boolean = False
 
     Dim bACK_Received As Boolean = False
-    Dim bResponsePending As Boolean = False
-    Dim nResponseWaitCount As Integer = 0
 
-    Dim bInputDataPending As Boolean = False
     Dim dLoadElapsTime As Date
 
     Dim bCommPortSelectError As Boolean = False
@@ -73,7 +69,6 @@ Partial Public Class frmMain
     Dim sVideoIDRecord As String = "" '  to hold from file(First!SizxxxxBASE:xxxxxxxxLIM:xxxxxxxxCSUM:xxxx)
     Dim nMinimumVideoAddress As Long = 0
     Dim nMaximumVideoAddress As Long = 0
-    Dim nRecordLength As Integer = 0
     Dim nVideoDownLoadType As Integer = 0
     Dim nToggleCount As Integer = 0         ' TI response wait on/off flag counter
 #End Region

@@ -685,7 +685,6 @@ Public Class frmSerialCommands
 
         Dim Path As String = ""
         Dim sNewTablePath As String = ""
-        Dim sOldTablePath As String = ""
 
         Try
             If Not FileIO.FileSystem.DirectoryExists(sUserApplicationDirectory) Then
@@ -698,7 +697,6 @@ Public Class frmSerialCommands
                 End If
             End If
 
-            sOldTablePath = sUserApplicationDirectory & "\LanneVo_SerialCommandsOld.xml"
             sNewTablePath = sUserApplicationDirectory & "\LanneVo_SerialCommands.xml"
 
             If FileIO.FileSystem.FileExists(sNewTablePath) Then
