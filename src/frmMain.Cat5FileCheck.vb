@@ -7,10 +7,6 @@ Imports Microsoft.Win32.Registry
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    'NOTE: The following procedure is required by the Windows Form Designer
-    'It can be modified using the Windows Form Designer.  
-    'Do not modify it using the code editor.
-
     Private Function CheckCAT5_FPGAFile(ByVal strLoadFilePath As String, ByVal sRefString As String, ByRef nFileStart As Integer, ByRef nFileEnd As Integer, ByRef nFileLen As Long) As Boolean
 
         Dim sLine As String = ""
