@@ -47,7 +47,7 @@ Partial Public Class frmMain
                 Case 1
                     bWriteCommand(7) = Asc(sAddress.Substring(0, 1))
                 Case Else
-                    WriteEEPromByte = -1
+                    WriteEEPromByte = RTN_ERROR
                     Exit Function
             End Select
 
@@ -77,16 +77,16 @@ Partial Public Class frmMain
             SendPanasonic(bWriteCommand)
             nResponseTimeout = 10
             ' Success requires a "WE:OK" reply. Any other reply is logged and returns -1.
-            If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = 0 Then
+            If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = RTN_GOOD Then
                 If (sResponse.ToUpper.Contains("WE:")) AndAlso (sResponse.ToUpper.Contains("WE:OK")) Then
-                    WriteEEPromByte = 0
+                    WriteEEPromByte = RTN_GOOD
                 Else
                     UpdateProgressStatus(sResponse)
-                    WriteEEPromByte = -1
+                    WriteEEPromByte = RTN_ERROR
                 End If
             Else
                 UpdateProgressStatus("Timeout")
-                WriteEEPromByte = -2
+                WriteEEPromByte = RTN_TIMEOUT
             End If
         Else 'Sanyo Functions
             'Set Address and data fields
@@ -107,7 +107,7 @@ Partial Public Class frmMain
                 Case 1
                     bSanyoCommand(6) = Convert.ToInt32(sAddress.Substring(0, 1), 16)
                 Case Else
-                    WriteEEPromByte = -1
+                    WriteEEPromByte = RTN_ERROR
                     Exit Function
             End Select
 
@@ -122,17 +122,17 @@ Partial Public Class frmMain
             Threading.Thread.Sleep(10)
             SendSanyo(bSanyoCommand, 11)
             nResponseTimeout = 10
-            If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = 0 Then
+            If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = RTN_GOOD Then
                 ' A Sanyo write counts as successful only when the reply ends in "FA".
                 If sResponse.ToUpper.EndsWith("FA") Then
-                    WriteEEPromByte = 0
+                    WriteEEPromByte = RTN_GOOD
                 Else
                     UpdateProgressStatus(sResponse)
                     WriteEEPromByte = -3
                 End If
             Else
                 UpdateProgressStatus("Timeout")
-                WriteEEPromByte = -2
+                WriteEEPromByte = RTN_TIMEOUT
             End If
         End If
     End Function
@@ -190,43 +190,43 @@ Partial Public Class frmMain
 
         If bPanasonic Then
             UpdateProgressStatus(" 0408 > 00")
-            If SendPanasonic(bPanasonicCommand) = 0 Then
+            If SendPanasonic(bPanasonicCommand) = RTN_GOOD Then
                 nResponseTimeout = 10
-                If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = 0 Then
+                If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = RTN_GOOD Then
                     If sResponse.ToUpper.Contains("%WE:OK") Then
                         UpdateProgressStatus("OK")
-                        SetParityMode = 0
+                        SetParityMode = RTN_GOOD
                     Else
                         UpdateProgressStatus(sResponse)
-                        SetParityMode = -1
+                        SetParityMode = RTN_ERROR
                     End If
                 Else
                     UpdateProgressStatus("Timeout")
-                    SetParityMode = -1
+                    SetParityMode = RTN_ERROR
                 End If
             Else
                 UpdateProgressStatus("Write Error")
-                SetParityMode = -1
+                SetParityMode = RTN_ERROR
             End If
         Else
             UpdateProgressStatus(".0408 > 00")
-            If SendSanyo(bSanyoCommand, 11) = 0 Then
+            If SendSanyo(bSanyoCommand, 11) = RTN_GOOD Then
                 nResponseTimeout = 10
-                If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = 0 Then
+                If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = RTN_GOOD Then
                     If sResponse.ToUpper.Contains("FA") Then
                         UpdateProgressStatus("OK")
-                        SetParityMode = 0
+                        SetParityMode = RTN_GOOD
                     Else
                         UpdateProgressStatus(sResponse)
-                        SetParityMode = -1
+                        SetParityMode = RTN_ERROR
                     End If
                 Else
                     UpdateProgressStatus("Timeout")
-                    SetParityMode = -1
+                    SetParityMode = RTN_ERROR
                 End If
             Else
                 UpdateProgressStatus("Write Error")
-                SetParityMode = -1
+                SetParityMode = RTN_ERROR
             End If
         End If
 
@@ -241,26 +241,26 @@ Partial Public Class frmMain
         Dim sResponse As String = ""
         Dim nResponseTimeout As Integer
 
-        If SendPanasonic(bPanasonicCommand) = 0 Then
+        If SendPanasonic(bPanasonicCommand) = RTN_GOOD Then
 
             If bLogDataAll Then UpdateProgressStatus(" Get Checksum ")
             nResponseTimeout = 12
-            If ReceiveCameraResponse(sResponse, nResponseTimeout, 20) = 0 Then
+            If ReceiveCameraResponse(sResponse, nResponseTimeout, 20) = RTN_GOOD Then
                 If sResponse.ToUpper.Contains("%RFS:") Then
                     ' Takes the 8 hex digits after the first colon in the reply, a 32-bit value. A
                     ' reply with fewer than 8 characters after that colon throws here instead of
                     ' returning -1.
                     nChecksum = Convert.ToInt32(sResponse.Substring(sResponse.IndexOf(":") + 1, 8), 16)
                     If bLogDataAll Then UpdateProgressStatus(" " & sResponse.Substring(sResponse.IndexOf(":") + 1, 8))
-                    GetFlashChecksum = 0
+                    GetFlashChecksum = RTN_GOOD
                 Else
-                    GetFlashChecksum = -1
+                    GetFlashChecksum = RTN_ERROR
                 End If
             Else
-                GetFlashChecksum = -2
+                GetFlashChecksum = RTN_TIMEOUT
             End If
         Else
-            GetFlashChecksum = -1
+            GetFlashChecksum = RTN_ERROR
         End If
 
     End Function
@@ -287,30 +287,30 @@ Partial Public Class frmMain
                 bPanasonicCommand(5) = "&h" & 31 + nIndex    'Skip "&h3A - ":" Char
             End If
 
-            If SendPanasonic(bPanasonicCommand) = 0 Then
+            If SendPanasonic(bPanasonicCommand) = RTN_GOOD Then
                 If bLogDataAll Then UpdateProgressStatus(" Erase Flash " & Hex(nIndex) & "0000")
                 nResponseTimeout = 10
-                If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = 0 Then
+                If ReceiveCameraResponse(sResponse, nResponseTimeout, 10) = RTN_GOOD Then
                     If sResponse.ToUpper.Contains("%EF:OK") Then
                         If bLogDataAll Then UpdateProgressStatus("OK")
                     Else
                         UpdateProgressStatus(sResponse)
-                        EraseFlash = -1
+                        EraseFlash = RTN_ERROR
                         Exit Function
                     End If
                 Else
                     UpdateProgressStatus("Timeout")
-                    EraseFlash = -1
+                    EraseFlash = RTN_ERROR
                     Exit Function
                 End If
             Else
                 UpdateProgressStatus("Write Failed")
-                EraseFlash = -1
+                EraseFlash = RTN_ERROR
                 Exit Function
             End If
         Next nIndex
         If bLogDataAll = False Then UpdateProgressStatus("OK")
-        EraseFlash = 0
+        EraseFlash = RTN_GOOD
     End Function
 
     Public Function WriteDataToFlash(ByVal sFullFilePath As String, Optional ByVal bLineCountOnly As Boolean = False) As Integer
@@ -367,7 +367,7 @@ Partial Public Class frmMain
                 If nLineCount > 200 Then
                     SS_Status.Items(0).Text = "Load file currupted, load aborted"
                     srLoadFile.Close()
-                    Return (-1)
+                    Return RTN_ERROR
                 End If
                 If nLineCount = 0 Then 'Nothing
                     ' Blank lines still advance the progress bar. Format "Percent" gives text such
@@ -381,7 +381,7 @@ Partial Public Class frmMain
                         If sData Like "*[!0-9A-Fa-f]*" Then
                             SS_Status.Items(0).Text = "Load file currupted-Bad count, load aborted"
                             srLoadFile.Close()
-                            Return (-1)
+                            Return RTN_ERROR
                         End If
                         ' The S2 count covers the 3 address bytes, the data and 1 checksum byte,
                         ' so data bytes = count - 4. Example: count 14h (20) carries 16 data
@@ -392,7 +392,7 @@ Partial Public Class frmMain
                         If sData Like "*[!0-9A-Fa-f]*" Then
                             SS_Status.Items(0).Text = "Load file currupted-Bad address, load aborted"
                             srLoadFile.Close()
-                            Return (-1)
+                            Return RTN_ERROR
                         End If
                         nLastAddress = Convert.ToInt32(sData, 16)
 
@@ -404,7 +404,7 @@ Partial Public Class frmMain
                                 If sData Like "*[!0-9A-Fa-f]*" Then
                                     SS_Status.Items(0).Text = "Load file currupted-Bad data, load aborted"
                                     srLoadFile.Close()
-                                    Return (-1)
+                                    Return RTN_ERROR
                                 End If
                                 nWriteBuffer(nBufferIndex + nIndex) = Convert.ToInt32(sData, 16)
                             Next nIndex
@@ -430,10 +430,10 @@ Partial Public Class frmMain
                                     ' nIndex equals the pad count and nBufferIndex becomes 256.
                                     nBufferIndex = nBufferIndex + nIndex
                                     'Write to flash the first part
-                                    If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> 0 Then
+                                    If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> RTN_GOOD Then
                                         SS_Status.Items(0).Text = "(0)Record Write failed, load aborted"
                                         srLoadFile.Close()
-                                        Return (-1)
+                                        Return RTN_ERROR
                                     End If
                                     'Now setup for next Location
                                     nStartAddress = nLastAddress
@@ -443,7 +443,7 @@ Partial Public Class frmMain
                                         If sData Like "*[!0-9A-Fa-f]*" Then
                                             SS_Status.Items(0).Text = "Load file currupted-Bad data, load aborted"
                                             srLoadFile.Close()
-                                            Return (-1)
+                                            Return RTN_ERROR
                                         End If
                                         'Append to load buffer
                                         nWriteBuffer(nBufferIndex + nIndex) = Convert.ToInt32(sData, 16)
@@ -463,10 +463,10 @@ Partial Public Class frmMain
                                     'Test if new buffer size is greater than available buffer
                                     If nLineCount > nBufferSize Then
                                         'Must write buffer to Flash and re-load and larger buffer
-                                        If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> 0 Then
+                                        If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> RTN_GOOD Then
                                             SS_Status.Items(0).Text = "(1)Record Write failed, load aborted"
                                             srLoadFile.Close()
-                                            Return (-1)
+                                            Return RTN_ERROR
                                         End If
                                         System.Array.Clear(nWriteBuffer, 0, nWriteBuffer.Length)
                                         nStartAddress = nLastAddress
@@ -478,7 +478,7 @@ Partial Public Class frmMain
                                         If sData Like "*[!0-9A-Fa-f]*" Then
                                             SS_Status.Items(0).Text = "Load file currupted-Bad data, load aborted"
                                             srLoadFile.Close()
-                                            Return (-1)
+                                            Return RTN_ERROR
                                         End If
                                         'Append to load buffer
                                         nWriteBuffer(nBufferIndex + nIndex) = Convert.ToInt32(sData, 16)
@@ -487,10 +487,10 @@ Partial Public Class frmMain
                             Else
                                 If nLineCount > nBufferSize Then
                                     'Must write buffer to Flash and re-load and larger buffer
-                                    If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> 0 Then
+                                    If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> RTN_GOOD Then
                                         SS_Status.Items(0).Text = "(2)Record Write failed, load aborted"
                                         srLoadFile.Close()
-                                        Return (-1)
+                                        Return RTN_ERROR
                                     End If
                                     System.Array.Clear(nWriteBuffer, 0, nWriteBuffer.Length)
                                     nStartAddress = nLastAddress
@@ -503,7 +503,7 @@ Partial Public Class frmMain
                                     If sData Like "*[!0-9A-Fa-f]*" Then
                                         SS_Status.Items(0).Text = "Load file currupted-Bad data, load aborted"
                                         srLoadFile.Close()
-                                        Return (-1)
+                                        Return RTN_ERROR
                                     End If
                                     'Append to load buffer
                                     nWriteBuffer(nBufferIndex + nIndex) = Convert.ToInt32(sData, 16)
@@ -519,10 +519,10 @@ Partial Public Class frmMain
                         ' Pending bytes reach flash only here or on an overflow flush. A file
                         ' without an S8 record therefore leaves its last buffer unwritten. S0, S1,
                         ' S3 and other records fall through and are skipped.
-                        If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> 0 Then
+                        If WriteFlashData(nStartAddress, nBufferIndex, nWriteBuffer) <> RTN_GOOD Then
                             SS_Status.Items(0).Text = "(3)Record Write failed, load aborted"
                             srLoadFile.Close()
-                            Return (-1)
+                            Return RTN_ERROR
                         End If
                     Else
                         'Simply ignore this data- No need to write to Flash Memory
@@ -542,9 +542,9 @@ Partial Public Class frmMain
             SS_Status.Items(0).Text = ex.Message & ", load aborted"
             srLoadFile.Close()
             Threading.Thread.Sleep(1000)
-            Return (-1)
+            Return RTN_ERROR
         End Try
-        Return (0)
+        Return RTN_GOOD
     End Function
 
     Public Function WriteDefinitionToEEProm(ByVal sFullFilePath As String, Optional ByVal bLineCountOnly As Boolean = False) As Integer
@@ -596,7 +596,7 @@ Partial Public Class frmMain
                 If nToWriteCount > 200 Then
                     SS_Status.Items(0).Text = "Definition file currupted, load aborted"
                     srLoadFile.Close()
-                    Return (-1)
+                    Return RTN_ERROR
                 End If
                 If nToWriteCount = 0 Then 'Nothing
                     Me.Text = MyExeName & " " & Format(PBLoadProgress.Value / PBLoadProgress.Maximum, "Percent") & " Complete"
@@ -608,7 +608,7 @@ Partial Public Class frmMain
                         If sAddress Like "*[!0-9A-Fa-f]*" Then
                             SS_Status.Items(0).Text = "Address field invalid - Not ASCII Hex, load aborted"
                             srLoadFile.Close()
-                            Return (-1)
+                            Return RTN_ERROR
                         End If
                         sValue = sLoadLine.Substring(sLoadLine.IndexOf(",") + 1)
                         If sValue.IndexOf(",") = 2 Or sValue.Length = 2 Then
@@ -620,7 +620,7 @@ Partial Public Class frmMain
                             If sData Like "*[!0-9A-Fa-f]*" Then
                                 SS_Status.Items(0).Text = "Data field invalid - - Not ASCII Hex, load aborted"
                                 srLoadFile.Close()
-                                Return (-1)
+                                Return RTN_ERROR
                             End If
                             UpdateProgressStatus(sDos & sAddress & " > " & sData)
                             nResult = WriteEEPromByte(sAddress, sData)
@@ -659,12 +659,12 @@ Partial Public Class frmMain
                         Else
                             SS_Status.Items(0).Text = "Data field invalid - Not length of 2, load aborted"
                             srLoadFile.Close()
-                            Return (-1)
+                            Return RTN_ERROR
                         End If
                     Else
                         SS_Status.Items(0).Text = "Address field invalid - Not length of 4, load aborted"
                         srLoadFile.Close()
-                        Return (-1)
+                        Return RTN_ERROR
                     End If
                     'End of current record write
                     Me.Text = MyExeName & " " & Format(PBLoadProgress.Value / PBLoadProgress.Maximum, "Percent") & " Complete"
@@ -679,9 +679,9 @@ Write_Next_record:
             SS_Status.Items(0).Text = ex.Message & ", load aborted"
             srLoadFile.Close()
             Threading.Thread.Sleep(1000)
-            Return (-1)
+            Return RTN_ERROR
         End Try
-        Return (0)
+        Return RTN_GOOD
     End Function
 
     ''' <summary>
@@ -742,14 +742,14 @@ Write_Next_record:
         End If
 
         If RBSanyo.Checked Then
-            If SendSanyo(bSanyoCommand, 9) = 0 Then
-                If ReceiveCameraResponse(sResponce, 10, 10) = 0 Then
+            If SendSanyo(bSanyoCommand, 9) = RTN_GOOD Then
+                If ReceiveCameraResponse(sResponce, 10, 10) = RTN_GOOD Then
                     ' The probe frame addresses 0408, the location SetParityMode writes. Its
                     ' checksum byte 90 matches SendSanyo's rule: 128+25+1+4+8=166, XOR 255=89,
                     ' +1=90.
                     If sResponce.StartsWith("C0") And sResponce.EndsWith("FA") Then
                         UpdateProgressStatus("Normal Mode")
-                        Return (0)
+                        Return RTN_GOOD
                     End If
                 End If
             End If
@@ -759,16 +759,16 @@ Write_Next_record:
         ' Panasonic is selected. Either path returns 0 only on its expected reply and -1
         ' otherwise.
         If OpenCommunications(False) = 0 Then
-            If SendPanasonic(bPanasonicCommand) = 0 Then
-                If ReceiveCameraResponse(sResponce, 10, 10) = 0 Then
+            If SendPanasonic(bPanasonicCommand) = RTN_GOOD Then
+                If ReceiveCameraResponse(sResponce, 10, 10) = RTN_GOOD Then
                     If sResponce.ToUpper.Contains("%RE:") Then
                         UpdateProgressStatus("Safe Mode")
-                        Return (0)
+                        Return RTN_GOOD
                     End If
                 End If
             End If
         End If
-        Return (-1)
+        Return RTN_ERROR
     End Function
 
     Private Function WriteFirmwareToCamera() As Integer
@@ -785,23 +785,23 @@ Write_Next_record:
 
             SS_Status.Items(0).Text = "Prepare camera for Update"
             SS_Status.Refresh()
-            If SetFlashWriteMode(True) = 0 Then
+            If SetFlashWriteMode(True) = RTN_GOOD Then
 
                 SS_Status.Items(0).Text = "Erase Flash"
                 SS_Status.Refresh()
 
                 'Erase flash
-                If EraseFlash() = 0 Then
+                If EraseFlash() = RTN_GOOD Then
                     ' File Data
                     SS_Status.Items(0).Text = "Write firmware to camera"
                     SS_Status.Refresh()
-                    If WriteDataToFlash(sLoadFilePath) = 0 Then 'Standard data loading routine
+                    If WriteDataToFlash(sLoadFilePath) = RTN_GOOD Then 'Standard data loading routine
 
                         If bLogDataAll Then SS_Status.Items(0).Text = "Get Checksum from camera"
                         ' A bLogDataAll message is shown only when that flag is set, but the
                         ' pauses always run.
                         Threading.Thread.Sleep(500)
-                        If GetFlashChecksum(nCheckSum) = 0 Then
+                        If GetFlashChecksum(nCheckSum) = RTN_GOOD Then
                             If bLogDataAll Then SS_Status.Items(0).Text = "Calculate local checksum " & Hex(nCheckSum)
                             SS_Status.Refresh()
                             Threading.Thread.Sleep(500)
@@ -818,11 +818,11 @@ Write_Next_record:
                                     SS_Status.Refresh()
 
                                     Threading.Thread.Sleep(500)
-                                    If SetFlashWriteMode(False) = 0 Then
+                                    If SetFlashWriteMode(False) = RTN_GOOD Then
                                         SS_Status.Items(0).Text = "End Flash write Processing"
                                         SS_Status.Refresh()
                                         Threading.Thread.Sleep(500)
-                                        Return (0)
+                                        Return RTN_GOOD
                                     End If
                                 End If
                             End If
@@ -831,7 +831,7 @@ Write_Next_record:
                 End If
             End If
         End If
-        Return (-1)
+        Return RTN_ERROR
     End Function
 
     Private Function WriteDefinitionFileToCamera() As Integer
@@ -840,7 +840,7 @@ Write_Next_record:
             SS_Status.Refresh()
             Return (WriteDefinitionToEEProm(gFullFileDefinitionPath))
         End If
-        Return (-1)
+        Return RTN_ERROR
     End Function
 
     Public Sub UpdateProgressStatus(Optional ByVal sMessage As String = "")

@@ -169,7 +169,7 @@ Partial Public Class frmMain
                 SS_Status.Refresh()
                 ' Flash mode must be entered and parity set before any firmware data is sent.
                 ' Either failure cleans up here and jumps past the final cleanup.
-                If StartFlashWrite() <> 0 Then
+                If StartFlashWrite() <> RTN_GOOD Then
                     SS_Status.Items(0).Text = "Flash Load Failed"
                     DisableForLoad(False)
                     CloseCommunications()
@@ -183,7 +183,7 @@ Partial Public Class frmMain
                     UpdateProgressStatus("")
                 End If
 
-                If StartFlashWriteParity(False) <> 0 Then
+                If StartFlashWriteParity(False) <> RTN_GOOD Then
                     SS_Status.Items(0).Text = "Flash Load Failed"
                     DisableForLoad(False)
                     CloseCommunications()
@@ -338,24 +338,24 @@ RequestCanceled:
         sStartFlWrite = System.Text.Encoding.ASCII.GetBytes("%RE:8004:01")
         If bMode = True Then
             UpdateProgressStatus(" Set Flash Write Mode")
-            If SendPanasonic(sbuffer) <> 0 Then
+            If SendPanasonic(sbuffer) <> RTN_GOOD Then
                 UpdateProgressStatus("Write Error")
-                Return -1
+                Return RTN_ERROR
             End If
         Else
             UpdateProgressStatus(" Set Flash Normal Mode")
             ' End firmware write and put camera into normal mode
-            If SendPanasonic(sStopFlashTable) <> 0 Then
+            If SendPanasonic(sStopFlashTable) <> RTN_GOOD Then
                 ' %RE is sent here only when sending %SF:END fails. Either way, the reply must
                 ' then contain %SF:OK.
-                If SendPanasonic(sStartFlWrite) <> 0 Then
+                If SendPanasonic(sStartFlWrite) <> RTN_GOOD Then
                     UpdateProgressStatus("Write Error")
-                    Return -1
+                    Return RTN_ERROR
                 End If
             End If
 
         End If
-        If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+        If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
             If sPayload.ToUpper.Contains("%SF:OK") Then
                 UpdateProgressStatus("OK")
                 ' Leaving flash mode also sends %RE after the acknowledgement, waits 2 s and
@@ -363,7 +363,7 @@ RequestCanceled:
                 ' change the return value.
                 If bMode = False Then
                     UpdateProgressStatus(" End Flash Write Mode")
-                    If SendPanasonic(sStartFlWrite) = 0 Then
+                    If SendPanasonic(sStartFlWrite) = RTN_GOOD Then
                         ReceiveCameraResponse(sPayload, 20, 10)
                     Else
                         UpdateProgressStatus("Write Error")
@@ -372,13 +372,13 @@ RequestCanceled:
                     ResetModule(False)
                     ReceiveCameraResponse(sPayload, 10, 10)
                 End If
-                Return 0
+                Return RTN_GOOD
             Else
-                Return -1
+                Return RTN_ERROR
             End If
         Else
             UpdateProgressStatus("Timeout")
-            Return -1
+            Return RTN_ERROR
         End If
     End Function
 
@@ -488,16 +488,16 @@ RequestCanceled:
         ' else, and -2 when no answer arrives.
         SendPanasonic(sCam)
         Thread.Sleep(10)
-        If ReceiveCameraResponse(sResponse, 10, 10) = 0 Then
+        If ReceiveCameraResponse(sResponse, 10, 10) = RTN_GOOD Then
             If sResponse.ToUpper.Contains("WFZ:OK") Then
-                Return 0
+                Return RTN_GOOD
             Else
-                Return -1
+                Return RTN_ERROR
             End If
 
         Else
 
-            Return -2
+            Return RTN_TIMEOUT
         End If
     End Function
 
@@ -525,25 +525,25 @@ RequestCanceled:
                 UpdateProgressStatus("Check Mode")
                 ' The count passed to SendSanyo must match the frame length: 9 for the mode check,
                 ' 11 for the write frames.
-                If SendSanyo(sCheckMode, 9, True) = 0 Then
-                    If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                If SendSanyo(sCheckMode, 9, True) = RTN_GOOD Then
+                    If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                         ' A reply framed from "C0" to "FA" is taken as normal mode. Any other
                         ' reply, or none, drops through to the parity-forced ASCII path below.
                         If sPayload.StartsWith("C0") And sPayload.EndsWith("FA") Then
                             ' Sanyo Camera standard Mode 0E
                             UpdateProgressStatus("Normal Mode")
                             UpdateProgressStatus(".0EF7 > 5A")
-                            If SendSanyo(sStartFirmwareWriteSizeAddress, 11, True) = 0 Then
-                                If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                            If SendSanyo(sStartFirmwareWriteSizeAddress, 11, True) = RTN_GOOD Then
+                                If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                                     If sPayload.EndsWith("FA") Then
                                         UpdateProgressStatus("OK")
                                         UpdateProgressStatus(".0EF8 > A5")
-                                        If SendSanyo(sSanyoFinalCheck, 11, True) = 0 Then
+                                        If SendSanyo(sSanyoFinalCheck, 11, True) = RTN_GOOD Then
 
-                                            If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                                            If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                                                 If sPayload.EndsWith("FA") Then
                                                     UpdateProgressStatus("OK")
-                                                    Return 0
+                                                    Return RTN_GOOD
                                                 Else
                                                     UpdateProgressStatus(sPayload)
                                                 End If
@@ -558,7 +558,7 @@ RequestCanceled:
                                         ' the 0EF8 step then failed. A send failure or an
                                         ' unacknowledged 0EF7 falls through to the fallback
                                         ' instead.
-                                        Return -1
+                                        Return RTN_ERROR
                                     End If
                                 End If
                             End If
@@ -576,16 +576,16 @@ RequestCanceled:
 
                 ' Start Firmware Update
                 UpdateProgressStatus(" 0EF7 > 5A")
-                If SendPanasonic(sStartFirmwareWriteHead) = 0 Then
-                    If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                If SendPanasonic(sStartFirmwareWriteHead) = RTN_GOOD Then
+                    If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                         If sPayload.ToUpper.Contains("%WE:OK") Then
                             UpdateProgressStatus("OK")
                             UpdateProgressStatus(" 0EF8 > A5")
-                            If SendPanasonic(sStartFirmwareWriteFinalCheck) = 0 Then
-                                If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                            If SendPanasonic(sStartFirmwareWriteFinalCheck) = RTN_GOOD Then
+                                If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                                     If sPayload.ToUpper.Contains("%WE:OK") Then
                                         UpdateProgressStatus("OK")
-                                        Return 0
+                                        Return RTN_GOOD
                                     Else
                                         UpdateProgressStatus(sPayload)
                                     End If
@@ -605,24 +605,24 @@ RequestCanceled:
                 End If
 
             End If
-            Return -1
+            Return RTN_ERROR
 
         Else
             ' Open Communications
             If OpenCommunications(False) = 0 Then
                 ' Start Firmware Update
                 UpdateProgressStatus(" 0EF7 > 5A")
-                If SendPanasonic(sStartFirmwareWriteHead) = 0 Then
-                    If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                If SendPanasonic(sStartFirmwareWriteHead) = RTN_GOOD Then
+                    If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                         If sPayload.ToUpper.Contains("%WE:OK") Then
                             UpdateProgressStatus("OK")
                             UpdateProgressStatus(" 0EF8 > A5")
-                            If SendPanasonic(sStartFirmwareWriteFinalCheck) = 0 Then
+                            If SendPanasonic(sStartFirmwareWriteFinalCheck) = RTN_GOOD Then
                                 ' 0EF8 response 
-                                If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                                If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                                     If sPayload.ToUpper.Contains("%WE:OK") Then
                                         UpdateProgressStatus("OK")
-                                        Return 0
+                                        Return RTN_GOOD
                                     Else
                                         UpdateProgressStatus(sPayload)
                                     End If
@@ -638,7 +638,7 @@ RequestCanceled:
                             UpdateProgressStatus(sPayload)
                             ResetModule(False)
                         End If
-                        Return -1
+                        Return RTN_ERROR
                     Else
                         ' Only a missing reply to 0EF7 leads here: the port is reopened with True
                         ' and parity forced before the writes are retried.
@@ -647,28 +647,28 @@ RequestCanceled:
                             UpdateProgressStatus("Safe Mode")
                             ' Start Firmware Update
                             UpdateProgressStatus(" 0EF7 > 5A")
-                            If SendPanasonic(sStartFirmwareWriteHead) = 0 Then
-                                If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                            If SendPanasonic(sStartFirmwareWriteHead) = RTN_GOOD Then
+                                If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                                     If sPayload.ToUpper.Contains("%WE:OK") Then
                                         UpdateProgressStatus("OK")
                                         UpdateProgressStatus(" 0EF8 > A5")
-                                        If SendPanasonic(sStartFirmwareWriteFinalCheck) = 0 Then
+                                        If SendPanasonic(sStartFirmwareWriteFinalCheck) = RTN_GOOD Then
                                             ' 0EF8 response 
                                             ReceiveCameraResponse(sPayload, 10, 10)
                                             If sPayload.ToUpper.Contains("%WE:OK") Then
                                                 UpdateProgressStatus("OK")
-                                                Return 0
+                                                Return RTN_GOOD
                                             End If
                                         End If
                                     End If
                                 End If
                             End If
-                            Return -1
+                            Return RTN_ERROR
                         End If
                     End If
                 End If
             End If
-            Return -1
+            Return RTN_ERROR
         End If
 
 
@@ -687,18 +687,18 @@ RequestCanceled:
         UpdateProgressStatus(" 0400 > 5A")
         ' Both writes must be acknowledged with %WE:OK, 10 ms apart. Any send failure, timeout or
         ' other reply returns -1.
-        If SendPanasonic(sStartFirmwareEnd) = 0 Then
-            If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+        If SendPanasonic(sStartFirmwareEnd) = RTN_GOOD Then
+            If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                 If sPayload.ToUpper.Contains("%WE:OK") Then
                     UpdateProgressStatus("OK")
                     Thread.Sleep(10)
                     UpdateProgressStatus(" 0401 > 55")
-                    If SendPanasonic(sStartFirmwareFailsafeEnd) = 0 Then
-                        If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+                    If SendPanasonic(sStartFirmwareFailsafeEnd) = RTN_GOOD Then
+                        If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                             If sPayload.ToUpper.Contains("%WE:OK") Then
                                 UpdateProgressStatus("OK")
                                 Thread.Sleep(10)
-                                Return 0
+                                Return RTN_GOOD
                             Else
                                 UpdateProgressStatus(sPayload)
                             End If
@@ -718,7 +718,7 @@ RequestCanceled:
         Else
             UpdateProgressStatus("Write Error")
         End If
-        Return -1
+        Return RTN_ERROR
 
     End Function
 
@@ -737,20 +737,20 @@ RequestCanceled:
             ReceiveCameraResponse(sPayload, 10, 10)
             ResetModule(True)
             ReceiveCameraResponse(sPayload, 10, 10)
-            Return 0
+            Return RTN_GOOD
         End If
 
         ' The transport is chosen by the radio buttons at call time: ASCII command for Panasonic,
         ' binary frame otherwise.
         If RBPanasonic.Checked = True Then
             UpdateProgressStatus(" 0408 > 00")
-            If SendPanasonic(sSetEveParity) = 0 Then
-                If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+            If SendPanasonic(sSetEveParity) = RTN_GOOD Then
+                If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                     If sPayload.ToUpper.Contains("%WE:OK") Then
                         UpdateProgressStatus("OK")
                         ResetModule(False)
                         ReceiveCameraResponse(sPayload, 10, 10)
-                        Return 0
+                        Return RTN_GOOD
                     Else
                         UpdateProgressStatus(sPayload)
                     End If
@@ -762,8 +762,8 @@ RequestCanceled:
             End If
         Else
             UpdateProgressStatus(".0408 > 00")
-            If SendSanyo(sSetEveSanyoParity, 11, True) = 0 Then
-                If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+            If SendSanyo(sSetEveSanyoParity, 11, True) = RTN_GOOD Then
+                If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                     If sPayload.EndsWith("FA") Then
                         UpdateProgressStatus("OK")
                         ResetModule(False)
@@ -772,7 +772,7 @@ RequestCanceled:
                         ' module is reset again. A failed reopen returns -1.
                         If OpenCommunications(False) = 0 Then
                             ResetModule(False)
-                            Return 0
+                            Return RTN_GOOD
                         End If
                     Else
                         UpdateProgressStatus(sPayload)
@@ -785,7 +785,7 @@ RequestCanceled:
             End If
         End If
 
-        Return -1
+        Return RTN_ERROR
 
     End Function
 
@@ -799,19 +799,19 @@ RequestCanceled:
             UpdateProgressStatus("Force Transport to None Parity")
             SendPanasonic(sSetNonParity)
             ResetModule(True)
-            Return 0
+            Return RTN_GOOD
         End If
         ' Set no parity
         UpdateProgressStatus(" 0408 > 04")
-        If SendPanasonic(sSetNonParity) = 0 Then
-            If ReceiveCameraResponse(sPayload, 10, 10) = 0 Then
+        If SendPanasonic(sSetNonParity) = RTN_GOOD Then
+            If ReceiveCameraResponse(sPayload, 10, 10) = RTN_GOOD Then
                 If sPayload.ToUpper.Contains("%WE:OK") Then
                     UpdateProgressStatus("OK")
                     ' The 3 s pause sits between the acknowledged write and the reset.
                     Thread.Sleep(3000)
                     ResetModule(False)
                     ReceiveCameraResponse(sPayload, 10, 10)
-                    Return 0
+                    Return RTN_GOOD
                 Else
                     UpdateProgressStatus(sPayload)
                 End If
@@ -822,7 +822,7 @@ RequestCanceled:
             UpdateProgressStatus("Write Error")
         End If
 
-        Return -1
+        Return RTN_ERROR
 
     End Function
 #End Region

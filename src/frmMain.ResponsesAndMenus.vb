@@ -399,17 +399,17 @@ Partial Public Class frmMain
 			Else
 				' Returns -1 when the port is closed or a write fails, and 0 when all Size bytes
 				' were written.
-				Return -1
+				Return RTN_ERROR
 			End If
 
 			If bLogDataAll Then UpdateProgressStatus(sMsg)
 			Application.DoEvents()
 
-			Return 0
+			Return RTN_GOOD
 
 		Catch ex As Exception
 			Application.DoEvents()
-			Return -1
+			Return RTN_ERROR
 		End Try
 	End Function
 
@@ -427,13 +427,13 @@ Partial Public Class frmMain
 
 		Try
 			If Not SerialPortLoad.IsOpen Then
-				Return -1
+				Return RTN_ERROR
 			End If
 
 			While SerialPortLoad.BytesToRead = 0
 				If DateDiff(DateInterval.Second, nStartTime, Now) > maxWaitSeconds Then
 					Application.DoEvents()
-					Return -2
+					Return RTN_TIMEOUT
 				End If
 
 			End While
@@ -479,11 +479,11 @@ Partial Public Class frmMain
 			If bLogDataAll Then UpdateProgressStatus(sMsg)
 			Application.DoEvents()
 
-			Return 0
+			Return RTN_GOOD
 
 		Catch ex As Exception
 			Application.DoEvents()
-			Return -1
+			Return RTN_ERROR
 		End Try
 	End Function
 
