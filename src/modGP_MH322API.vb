@@ -670,7 +670,7 @@ Module modGP_MH322API
 						
 						'loop through data bytes - adding each data byte
 						For ByteCounter = 0 To ByteCount - 1
-							TempBytes = ReceiveData.Substring(AS_CALCULATE_CHECKSUM + (ByteCounter * 2), 2)
+							TempBytes = ReceiveData.Substring(10 + (ByteCounter * 2), 2)
 							If TempBytes Like "*[!0-9A-Fa-f]*" Then
 								frmMain.SS_Status.Items(0).Text = "Load file currupted-Bad count, load aborted"
 								.Close()
@@ -791,10 +791,9 @@ Module modGP_MH322API
 						
 						'loop through data bytes - adding each data byte
 						For ByteCounter = 0 To ByteCount - 1
-							' AS_CALCULATE_CHECKSUM is 10, the position where data starts after
-							' "S2", two count digits and six address digits. Changing that
-							' constant moves this offset.
-							TempBytes = ReceiveData.Substring(AS_CALCULATE_CHECKSUM + (ByteCounter * 2), 2)
+							' 10 is the position where data starts after "S2", two count digits
+							' and six address digits.
+							TempBytes = ReceiveData.Substring(10 + (ByteCounter * 2), 2)
 							If TempBytes Like "*[!0-9A-Fa-f]*" Then
 								frmMain.SS_Status.Items(0).Text = "Load file currupted-Bad byte, chceksum aborted"
 								.Close()
