@@ -511,7 +511,7 @@ RequestCanceled:
         Dim sPayload As String = ""
 
         sStartFirmwareWriteHead = System.Text.Encoding.ASCII.GetBytes("%WE:0EF7:01:5A:F0")
-        sStartFirmwareWriteSizeAddress = New Byte() {160, 25, 1, 0, 14, 15, 7, 5, 10, XOFF, DNE}
+        sStartFirmwareWriteSizeAddress = New Byte() {160, 25, 1, 0, 14, 15, 7, 5, 10, 19, DNE}
         sStartFirmwareWriteFinalCheck = System.Text.Encoding.ASCII.GetBytes("%WE:0EF8:01:A5:0F")
         sSanyoFinalCheck = New Byte() {160, 25, 1, 0, 14, 15, 8, 10, 5, 18, DNE}
 
