@@ -560,7 +560,7 @@ Partial Public Class frmMain
         Dim sAddress As String = ""
         Dim sValue As String = ""
         Dim nToWriteCount As Integer = 0
-        Dim nResult As Integer = -1
+        Dim nResult As Integer = RTN_ERROR
         Dim sDos As String = " "
 
         ' Log lines are prefixed "." for Sanyo and " " for Panasonic, the same convention as
@@ -581,7 +581,7 @@ Partial Public Class frmMain
             End If
             If Not SerialPortLoad.IsOpen Then
                 ' An already open port is used with whatever settings it has.
-                If OpenCommunications(RBSanyo.Checked) <> 0 Then srLoadFile.Close() : Return (-1) 'For now we use dealer mode
+                If OpenCommunications(RBSanyo.Checked) <> RTN_GOOD Then srLoadFile.Close() : Return RTN_ERROR 'For now we use dealer mode
             End If
             'Process file
             While srLoadFile.EndOfStream = False
@@ -628,16 +628,16 @@ Partial Public Class frmMain
                             ' selected. It switches parity, reopens the port with
                             ' OpenCommunications(False) and retries once. A failure on any later
                             ' record returns WriteEEPromByte's code at once.
-                            If nResult <> 0 Then 'If 1st time after change of modes failed then go back to origonal parity mode
+                            If nResult <> RTN_GOOD Then 'If 1st time after change of modes failed then go back to origonal parity mode
                                 If bLoadAll01 = True Then
                                     If RBSanyo.Checked Then
                                         StartFlashWriteParity(True)
                                         Threading.Thread.Sleep(10)
-                                        If OpenCommunications(False) = 0 Then
+                                        If OpenCommunications(False) = RTN_GOOD Then
                                             sDos = " "
                                             UpdateProgressStatus(sDos & sAddress & " > " & sData)
                                             nResult = WriteEEPromByte(sAddress, sData)
-                                            If nResult = 0 Then
+                                            If nResult = RTN_GOOD Then
                                                 bLoadAll01 = False
                                                 UpdateProgressStatus("OK")
                                                 ' Jumping to Write_Next_record skips the progress
@@ -736,9 +736,9 @@ Write_Next_record:
         ' With bUseActiveMode the port opens for the selected camera type; otherwise it always
         ' opens with OpenCommunications(True).
         If bUseActiveMode Then 'Use dealer Mode
-            If OpenCommunications(RBSanyo.Checked) <> 0 Then Return (-1) 'For now we use dealer mode
+            If OpenCommunications(RBSanyo.Checked) <> RTN_GOOD Then Return RTN_ERROR 'For now we use dealer mode
         Else
-            If OpenCommunications(True) <> 0 Then Return (-1) 'For now we use dealer mode
+            If OpenCommunications(True) <> RTN_GOOD Then Return RTN_ERROR 'For now we use dealer mode
         End If
 
         If RBSanyo.Checked Then
@@ -758,7 +758,7 @@ Write_Next_record:
         ' Reached after a failed Sanyo probe (once parity has been switched) and directly when
         ' Panasonic is selected. Either path returns 0 only on its expected reply and -1
         ' otherwise.
-        If OpenCommunications(False) = 0 Then
+        If OpenCommunications(False) = RTN_GOOD Then
             If SendPanasonic(bPanasonicCommand) = RTN_GOOD Then
                 If ReceiveCameraResponse(sResponce, 10, 10) = RTN_GOOD Then
                     If sResponce.ToUpper.Contains("%RE:") Then
@@ -805,9 +805,10 @@ Write_Next_record:
                             If bLogDataAll Then SS_Status.Items(0).Text = "Calculate local checksum " & Hex(nCheckSum)
                             SS_Status.Refresh()
                             Threading.Thread.Sleep(500)
-                            ' 262144 is 0x40000, the first address EraseFlash clears. 983035 is
-                            ' 0xEFFFB, four below 0xEFFFF, where the last erased block ends.
-                            If CalculateBlockChecksum(sLoadFilePath, 262144, 983035, nHexCheckSum) = 0 Then
+                            ' CAM_START_ADDR is 0x40000, the first address EraseFlash clears.
+                            ' CAM_END_ADDR is 0xEFFFB, four below 0xEFFFF, where the last erased
+                            ' block ends.
+                            If CalculateBlockChecksum(sLoadFilePath, CAM_START_ADDR, CAM_END_ADDR, nHexCheckSum) = RTN_GOOD Then
                                 If bLogDataAll Then SS_Status.Items(0).Text = "Verify checksum Camera( " & Hex(nCheckSum) & ")= Update(" & Hex(nHexCheckSum) & ")"
                                 SS_Status.Refresh()
                                 Threading.Thread.Sleep(500)

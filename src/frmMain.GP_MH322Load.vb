@@ -114,8 +114,8 @@ Partial Public Class frmMain
 
         Dim lError As Boolean
         Dim sPayload As String = ""
-        Dim nRet As Integer = 0
-        Dim nEndRet As Integer = 0
+        Dim nRet As Integer = RTN_GOOD
+        Dim nEndRet As Integer = RTN_GOOD
         Dim nFirmwareEERomRecCnt As Integer = 0
         Dim nDefinitionRecCnt As Integer = 0
 
@@ -214,7 +214,7 @@ Partial Public Class frmMain
                     EndFlashWriteParity(False)
                     ResetModule(False)
                 End If
-                If nRet <> 0 Or nEndRet <> 0 Then
+                If nRet <> RTN_GOOD Or nEndRet <> RTN_GOOD Then
                     SS_Status.Items(0).Text = "Flash Load Failed"
                 End If
                 CloseCommunications()
@@ -222,8 +222,8 @@ Partial Public Class frmMain
             End If
             ' Without a firmware file both results stay 0, so a definition-only load still reaches
             ' this block.
-            If nRet = 0 And nEndRet = 0 Then
-                If OpenCommunications(RBSanyo.Checked) = 0 Then
+            If nRet = RTN_GOOD And nEndRet = RTN_GOOD Then
+                If OpenCommunications(RBSanyo.Checked) = RTN_GOOD Then
                     If lblDefinitionFileName.Text.Length > 0 And File.Exists(gFullFileDefinitionPath) Then
                         bFirmwareUpgradeActive = True
                         PBLoadProgress.Minimum = 0
@@ -267,7 +267,7 @@ Partial Public Class frmMain
                         UpdateProgressStatus("")
                         ' The status depends only on nDefRet; the reset and the response read
                         ' after it don't change the outcome.
-                        If nDefRet = 0 Then
+                        If nDefRet = RTN_GOOD Then
                             If lblLoadFileName.Text.Length > 0 Then
                                 SS_Status.Items(0).Text = "Firmware Flash and Config Loads successful"
                             Else
@@ -521,7 +521,7 @@ RequestCanceled:
         If RBSanyo.Checked = True Then
             ' The Sanyo branch opens the port with True; the Panasonic branch and the fallback
             ' open it with False.
-            If OpenCommunications(True) = 0 Then
+            If OpenCommunications(True) = RTN_GOOD Then
                 UpdateProgressStatus("Check Mode")
                 ' The count passed to SendSanyo must match the frame length: 9 for the mode check,
                 ' 11 for the write frames.
@@ -571,7 +571,7 @@ RequestCanceled:
             ' Fallback: force even parity over the binary transport, reopen with False and repeat
             ' the 0EF7/0EF8 writes as ASCII commands.
             UpdateProgressStatus("Safe Mode")
-            If OpenCommunications(False) = 0 Then
+            If OpenCommunications(False) = RTN_GOOD Then
                 ResetModule(False)
 
                 ' Start Firmware Update
@@ -609,7 +609,7 @@ RequestCanceled:
 
         Else
             ' Open Communications
-            If OpenCommunications(False) = 0 Then
+            If OpenCommunications(False) = RTN_GOOD Then
                 ' Start Firmware Update
                 UpdateProgressStatus(" 0EF7 > 5A")
                 If SendPanasonic(sStartFirmwareWriteHead) = RTN_GOOD Then
@@ -642,7 +642,7 @@ RequestCanceled:
                     Else
                         ' Only a missing reply to 0EF7 leads here: the port is reopened with True
                         ' and parity forced before the writes are retried.
-                        If OpenCommunications(True) = 0 Then
+                        If OpenCommunications(True) = RTN_GOOD Then
                             StartFlashWriteParity(True)
                             UpdateProgressStatus("Safe Mode")
                             ' Start Firmware Update
@@ -770,7 +770,7 @@ RequestCanceled:
                         ReceiveCameraResponse(sPayload, 10, 10)
                         ' After the Sanyo parity write, the port is reopened with False and the
                         ' module is reset again. A failed reopen returns -1.
-                        If OpenCommunications(False) = 0 Then
+                        If OpenCommunications(False) = RTN_GOOD Then
                             ResetModule(False)
                             Return RTN_GOOD
                         End If

@@ -215,10 +215,10 @@ Partial Public Class frmMain
             SerialPortLoad.DiscardInBuffer()
             SerialPortLoad.DiscardOutBuffer()
 
-            Return 0
+            Return RTN_GOOD
         Catch ex As Exception
             SS_Status.Items(0).Text = ex.Message
-            Return -1
+            Return RTN_ERROR
         End Try
 
     End Function
