@@ -50,7 +50,7 @@ Public Class ProductTableTests
         ProductRow("AutoPresenter")(4) = "CHANGED"
         Click(main.ResetProductsToolStripMenuItem)
         Assert.Contains("/kept/folder\kept.hex", Answer("Migration complete", "OK"))
-        WaitUntil(Function() OnUi(Function() main.CboProducts.Items.Count > 0))
+        WaitUntil(Function() ProductsReset() AndAlso OnUi(Function() main.CboProducts.Items.Count > 0))
         Assert.Equal("DSPIC33FJ256GP710", ProductRow("AutoPresenter")(4))
         Assert.Equal("kept.hex", ProductRow("TrackVIEW")(1))
         Assert.Contains("<LoadFile>kept.hex</LoadFile>", IO.File.ReadAllText(IO.Path.Combine(UserDirectory, "LanneVo", "LanneVo_ProductInfo.xml")))

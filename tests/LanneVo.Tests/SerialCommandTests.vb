@@ -4,13 +4,11 @@
 ''' </summary>
 Public Class SerialCommandTests
 
-    Private Shared ReadOnly ProductsReset As Reflection.FieldInfo = GetType(LanneVo.frmMain).GetField("bProductsReset", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-
     ''' <summary>Opens File > Serial Commands; after a product reset the first opening rebuilds the table.</summary>
     Private Shared Function OpenSerialCommands() As LanneVo.frmSerialCommands
         Dim main = TheProgram.Main()
         SelectProduct("TrackVIEW")
-        Dim rebuild = CBool(ProductsReset.GetValue(main))
+        Dim rebuild = ProductsReset()
         Click(main.CommandModeToolStripMenuItem)
         Dim dlg = DirectCast(WaitForForm(Function(f) TypeOf f Is LanneVo.frmSerialCommands), LanneVo.frmSerialCommands)
         If rebuild Then
@@ -118,7 +116,7 @@ Public Class SerialCommandTests
 
         Click(main.ResetProductsToolStripMenuItem)
         Answer("Migration complete", "OK")
-        WaitUntil(Function() CBool(ProductsReset.GetValue(main)))
+        WaitUntil(AddressOf ProductsReset)
         CloseSerialCommands(OpenSerialCommands())
         file = IO.File.ReadAllText(saved)
         Assert.Contains("8101040723FF", file)

@@ -114,6 +114,11 @@ Public Module TheProgram
         Return OnUi(Function() mMain.SS_Status.Items(0).Text)
     End Function
 
+    ''' <summary>True once Reset Products has run to its end, until the serial commands table is rebuilt.</summary>
+    Public Function ProductsReset() As Boolean
+        Return CBool(GetType(LanneVo.frmMain).GetField("bProductsReset", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(mMain))
+    End Function
+
     ''' <summary>The product's row of the running program's product table.</summary>
     Public Function ProductRow(ByVal product As String) As DataRow
         Return LanneVo.ModSettings.dsDataProductTable.Rows.Cast(Of DataRow).First(Function(r) r(0).ToString = product)
